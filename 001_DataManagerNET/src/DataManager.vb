@@ -627,8 +627,8 @@ Public Class DataManager
 
             mFileName = sFoundFile
             DxiAcq.ReadHeader(mFileName)
-            If DxiAcq.IdSwath() > GetLastIdSwath Then
-                GetLastIdSwath = DxiAcq.IdSwath()
+            If DxiAcq.IdSwath > GetLastIdSwath Then
+                GetLastIdSwath = DxiAcq.IdSwath
             End If
         Next
         DxiAcq = Nothing
@@ -1067,7 +1067,7 @@ Public Class DataManager
             ' This turns a per-channel sweep index into a C-scan column by shifting for the
             ' channel offset against the array origin. Example: XOffset 0.3, XMinArray 0.1, XCell
             ' 0.05 gives +4 columns.
-            IdSweep += CInt((ReviewModule.XOffset.Item(IdChannel) - ReviewModule.XMinArray.Item(mGPR_SYSTEM_ChannelArray.Id)) / ReviewModule.XCell.Item(IdChannel))
+            IdSweep += CInt((ReviewModule.XOffset(IdChannel) - ReviewModule.XMinArray(mGPR_SYSTEM_ChannelArray.Id)) / ReviewModule.XCell(IdChannel))
 
         End If
 
@@ -1390,7 +1390,7 @@ Public Class DataManager
         'Show the filename's Fileheader
         DxiAcq.ReadHeader(FileName)
 
-        If DxiAcq.IdSwath() = IdSwath Then
+        If DxiAcq.IdSwath = IdSwath Then
 
             DxiAcq.Load(FileName)
             CurrentRec = DxiAcq.CurrentRec

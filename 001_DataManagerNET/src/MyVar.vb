@@ -13,6 +13,21 @@ Module MyVar
     Public Const MigratedData As Integer = 3
     Public Const DetectionData As Integer = 4
 
+    Public Const DataType_RawData As Integer = RawData
+    Public Const DataType_ProcessedData As Integer = StdProcessData
+    Public Const DataType_MigrateData As Integer = MigratedData
+
+    Public Enum DataTypes3
+        Typ_Raw = RawData
+        Typ_Processed = StdProcessData
+        Typ_Migrated = MigratedData
+        Typ_Detect = DetectionData
+    End Enum
+
+    Public Enum eApplicationType
+        eFenrafenAntennaType = GPRScoutApp
+    End Enum
+
     Public Const OneVisioneApp As Integer = 0
     Public Const GPRScoutApp As Integer = 1
     Public Const OrfeusApp As Integer = 2

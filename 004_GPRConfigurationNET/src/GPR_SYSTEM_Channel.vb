@@ -31,7 +31,8 @@ Public Class GPR_SYSTEM_Channel
 
     ''' <summary>
     ''' Returns False without setting derived fields if either antenna or the TX/RX lookup fails.
-    ''' Otherwise it sets PropVel, Polarization, Freq_MHz, DBistatic, YTimeCell and YCell.
+    ''' Otherwise it sets PropVel, Polarization, Freq_MHz, DBistatic, the position Xs, Ys, Zs
+    ''' (midpoint of TX and RX), YTimeCell and YCell.
     ''' </summary>
     Public Function CompleteData(ByVal Antennas As ArrayList) As Boolean
         Dim Res As Boolean = False
@@ -59,6 +60,9 @@ Public Class GPR_SYSTEM_Channel
         Freq_MHz = Math.Round((MyTX.Freq_MHz + MyRx.Freq_MHz) / 2)
 
         DBistatic = Math.Abs(MyTX.Xs - MyRx.Xs)
+        Xs = (MyTX.Xs + MyRx.Xs) / 2
+        Ys = (MyTX.Ys + MyRx.Ys) / 2
+        Zs = (MyTX.Zs + MyRx.Zs) / 2
         ' VB "/" divides in floating point, so the integers do not truncate. NSamples = 0 gives
         ' Infinity rather than an error. For example, 100 ns over 500 samples gives 2e-10 s.
         YTimeCell = Range_ns / NSamples / 1000000000

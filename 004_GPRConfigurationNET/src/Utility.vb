@@ -1,4 +1,4 @@
-Module Utility
+Public Module Utility
     ''' <summary>
     ''' Rounds V to Ndecimal places (0..4) and turns any comma in the text into a dot: 3.14159 with
     ''' 2 gives "3.14" even under a decimal-comma culture. Any other Ndecimal formats V unrounded.
