@@ -124,7 +124,7 @@ Friend Class ACQ_ChArray
                     CurrentX = Math.Max(CurrentX, BScan.XOffset)
 
                     i = 1
-                    Do Until BScan.YOffset > CollChannel.Item(i).YOffset
+                    Do While BScan.YOffset > CollChannel.Item(i).YOffset
                         i += 1
                     Loop
                     CollChannel.Add(BScan, , i)
