@@ -79,6 +79,7 @@ Public Class DataManager
         End If
 
         ReviewModule.Init(MySystemConfig, AcqRadarPull, ZonePath)
+        ReviewModule.SetLineZero(MyLineZero)
         ReviewModule.UpDate()
 
     End Sub
