@@ -79,11 +79,11 @@ Module DXI_General_Module
 
         ' Six-digit zero-padded number, e.g. 1 gives 000001; the first unused number is taken, so
         ' existing files are not overwritten.
-        FileScan = ZonePath & "\" & FilePrefix & Mid(CStr(1000000 + Id1), 2) & ".scan"
+        FileScan = ZonePath & "\" & FilePrefix & Mid(CStr(1000000 + Id1), 2) & ".Scan"
 
         Do While My.Computer.FileSystem.FileExists(FileScan) = True
             Id1 = Id1 + 1
-            FileScan = ZonePath & "\" & FilePrefix & Mid(CStr(1000000 + Id1), 2) & ".scan"
+            FileScan = ZonePath & "\" & FilePrefix & Mid(CStr(1000000 + Id1), 2) & ".Scan"
         Loop
 
         dt = System.Text.Encoding.Default.GetBytes("VH01")

@@ -312,10 +312,10 @@ Friend Class DXI_Scan
         Id = 1
         ' Mid drops the leading 1, giving six digits. For example, Id 7 becomes "000007". The loop
         ' takes the first number with no existing file.
-        FileScan = ZonePath & "\" & ProcCode & Mid(1000000 + Id, 2) & ".scan"
+        FileScan = ZonePath & "\" & ProcCode & Mid(1000000 + Id, 2) & ".Scan"
         Do Until My.Computer.FileSystem.FileExists(FileScan) = False
             Id = Id + 1
-            FileScan = ZonePath & "\" & ProcCode & Mid(1000000 + Id, 2) & ".scan"
+            FileScan = ZonePath & "\" & ProcCode & Mid(1000000 + Id, 2) & ".Scan"
         Loop
         'Scrittura Versione
         HeaderBuffer = System.Text.Encoding.Default.GetBytes("VH01")

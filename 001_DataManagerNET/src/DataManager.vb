@@ -573,7 +573,7 @@ Public Class DataManager
 
         Dim FullDyrName As String
 
-        FullDyrName = ZonePath & "\" & "swath_" & Mid(CStr(10000 + IdSwath), 2)
+        FullDyrName = ZonePath & "\" & "Swath_" & Mid(CStr(10000 + IdSwath), 2)
 
         If My.Computer.FileSystem.DirectoryExists(FullDyrName) Then
             My.Computer.FileSystem.DeleteDirectory(FullDyrName, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -1243,7 +1243,7 @@ Public Class DataManager
 
     ''' <summary>
     ''' Builds the stored C-scan files for a swath once. It skips id 0, and it skips when the
-    ''' "swath_NNNN" folder already exists.
+    ''' "Swath_NNNN" folder already exists.
     ''' </summary>
     Public Sub MakeCScanFiles(ByVal IdSwath As Integer)
         Dim AcqArray As ACQ_ChArray = Nothing
@@ -1253,7 +1253,7 @@ Public Class DataManager
         Dim Dummy As Single
         Dim Buff() As Single
 
-        S = ZonePath & "\" & "swath_" & Mid(CStr(10000 + IdSwath), 2, 4)
+        S = ZonePath & "\" & "Swath_" & Mid(CStr(10000 + IdSwath), 2, 4)
         If (IdSwath = 0) Or My.Computer.FileSystem.DirectoryExists(S) Then Exit Sub
 
         AcqArray = Nothing
@@ -1309,7 +1309,7 @@ Public Class DataManager
         Dim ResultFile As String
         Dim FileIndex As Integer
 
-        FileList = My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "RAW*.SCAN")
+        FileList = My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "RAW*.Scan")
 
         ResultFile = ZonePath & "\" & "Log" & Mid(CStr(10000 + IdSwath), 2) & ".txt"
 

@@ -677,9 +677,7 @@ Module ReviewModule
 
         'Creazione del cscan dallo corrispondente array
         If Not Array Is Nothing Then
-            ' Windows paths ignore case, so "swath_" names the same folder that the readers open
-            ' as "Swath_".
-            Path2 = Path & "\" & "swath_" & Mid(CStr(10000 + IdSwath), 2)
+            Path2 = Path & "\" & "Swath_" & Mid(CStr(10000 + IdSwath), 2)
 
             ReDim CScanFileIndex(512)
             ReDim J2Buffer(0)
