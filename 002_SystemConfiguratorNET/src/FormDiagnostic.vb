@@ -13,6 +13,7 @@ Public Class FormDiagnostic
         myAntennaSystem = AntennaSystem
         SystemView.DefineStructure(myAntennaSystem)
         SystemView.CommentOnSystemEnabled = False
+        SweepView.Init(SystemDiagnostic)
         ComboChannel.Items.Clear()
         For i = 1 To myAntennaSystem.Channels.Count
             ComboChannel.Items.Add(CStr(i))
@@ -23,7 +24,6 @@ Public Class FormDiagnostic
         PictureRadarCommunication.Image = My.Resources.led_green
         PictureAntennaConnection.Image = My.Resources.led_green
         PictureRadarSignal.Image = My.Resources.led_green
-        SweepView.Init(SystemDiagnostic)
         SystemView.DrawAxisStyle = GridDrawingStyleEnum.Disabled
         SystemView.AntennaDrawingStyle = DrawingStyleEnum.DrawFilled
         SystemView.ChannelDrawingStyle = DrawingStyleEnum.DrawDashed

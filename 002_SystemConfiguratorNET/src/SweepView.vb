@@ -336,6 +336,14 @@ Class SweepView
 
     End Sub
 
+    Private Sub PictureView_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureView.MouseDoubleClick
+        Dim f As New FormSetAnalysisGraphic
+        If f.View(Grid) Then
+            Draw()
+        End If
+        f.Dispose()
+    End Sub
+
     Private Sub PictureView_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PictureView.Paint
         Dim i As Integer
         Dim x1 As Single, y1 As Single, X2 As Single, y2 As Single

@@ -28,6 +28,11 @@ Friend Class SystemView
         ' The zoom-in button sits left of zoom-out with a 1-pixel gap; both are assumed to have
         ' the same width.
         PictureZoomIn.Left = PictureZoomOut.Left - PictureZoomOut.Width - 1
+        ' Mono stacks the drawing panel over the controls in front of it until they are raised.
+        LabelInfo.BringToFront()
+        PictureZoomIn.BringToFront()
+        PictureZoomOut.BringToFront()
+        PictureArrow.BringToFront()
     End Sub
     Public Sub Init(ByVal MY_Owner_Form As Object)
         LabelInfo.Text = ""
