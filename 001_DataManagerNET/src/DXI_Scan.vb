@@ -192,7 +192,7 @@ Friend Class DXI_Scan
         Else
             GetData = -1
             If (IdSweep >= Channels(IdChannel).IdSweepMin) And (IdSweep <= Channels(IdChannel).IdSweepMax) Then
-                Index = Math.Max(IdSweep - Channels(IdChannel).IdSweepMin + 1 - 2, 1)
+                Index = Math.Max(IdSweep - Channels(IdChannel).IdSweepMin + 1, 1)
                 IdRec = Channels(IdChannel).NRec(Index)
                 GetData = 1
                 For I = IdSample1 To IdSample2
