@@ -133,16 +133,17 @@ Module Example
     End Function
 
     ''' <summary>
-    ''' The sweep a channel records with the antenna at X: the direct wave and the echoes of both
-    ''' pipes (Ricker wavelets), as 1-based Int16 samples.
+    ''' The sweep a channel records with the antenna at X: the direct wave, the echoes of both pipes
+    ''' (Ricker wavelets) and a little receiver noise, as 1-based Int16 samples.
     ''' </summary>
     Function Sweep(ByVal Ch As GPR_SYSTEM_Channel, ByVal X As Double) As Short()
         Dim J2Buffer(NSamples) As Short
+        Static Noise As New Random(1)
         Dim TPipeT As Double = 2 * Math.Sqrt((X + Ch.Xs - XPipeT) ^ 2 + DepthPipeT ^ 2) / PropVel * 1000000000.0
         Dim TPipeL As Double = 2 * Math.Sqrt((Ch.Ys - YPipeL) ^ 2 + DepthPipeL ^ 2) / PropVel * 1000000000.0
         For I As Integer = 1 To NSamples
             Dim T As Double = (I - 1) * Range_ns / NSamples
-            J2Buffer(I) = CShort(16000 * Ricker(T - 2) + 8000 * Ricker(T - 2 - TPipeT) + 8000 * Ricker(T - 2 - TPipeL))
+            J2Buffer(I) = CShort(16000 * Ricker(T - 2) + 8000 * Ricker(T - 2 - TPipeT) + 8000 * Ricker(T - 2 - TPipeL) + 30 * (Noise.NextDouble() - 0.5))
         Next
         Return J2Buffer
     End Function
