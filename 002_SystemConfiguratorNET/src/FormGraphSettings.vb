@@ -103,13 +103,13 @@ Friend Class FormGraphSettings
     Private Sub CommandApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CommandApply.Click
 
         OK = True
-        ' Hiding the modal form ends ShowDialog without closing it, so View can still read the
-        ' controls.
-        Me.Visible = False
+        ' DialogResult hides the modal form and ends ShowDialog without disposing it, so View can
+        ' still read the controls (hiding it by Visible leaves the owner disabled under Mono).
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub CommandCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CommandCancel.Click
         OK = False
-        Me.Visible = False
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

@@ -116,13 +116,13 @@ err:
     Private Sub CommandApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CommandApply.Click
         If (ValidData()) Then
             Ok = True
-            Me.Visible = False
+            Me.DialogResult = DialogResult.OK
         End If
     End Sub
 
     Private Sub CommandCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CommandCancel.Click
         Ok = False
-        Me.Visible = False
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
 End Class

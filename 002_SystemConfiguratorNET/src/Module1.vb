@@ -13,7 +13,7 @@ Module Module1
 
     Public Sub Init(ByVal Path As String)
         ApplicationPath = Path
-        ConfigurationImagePath = Path & "\Images\"
+        ConfigurationImagePath = IO.Path.Combine(Path, "Images") & IO.Path.DirectorySeparatorChar
         ' A 3 m by 2.2 m window centred on the origin, near the plan view's aspect.
         X0 = 0
         Y0 = 0
