@@ -166,9 +166,9 @@ Class ACQ_Sweep
                     ConvRealToInt2(NumLayersForDetection(IdChannel), J2Buffer(1), DetectionLayer(1))
                     For I = 1 To NumLayersForDetection(IdChannel)
                         If J2Buffer(I) <> 0 Then
-                            ' Non-zero layers are renumbered from the bottom: with 10 layers,
-                            ' layer 1 becomes 10 and layer 10 becomes 1. Zero stays 0.
-                            J2Buffer(I) = NumLayersForDetection(IdChannel) - I + 1
+                            ' Non-zero layers store the code of the depth of their maximum
+                            ' (EncodeDepth): shallower gives a larger value. Zero stays 0.
+                            J2Buffer(I) = EncodeDepth(I)
                         End If
                     Next
                     Call Swath.StoreSweep(DataType, IdChannel, Code, ClockCounter, WheelCounter, X, J2Buffer)

@@ -37,6 +37,20 @@ Public Class DataManager
     Private ChannelsStatus As Int16() '0->Disabled, 1->Enabled
     Private NewDetection As Boolean = True
     ''' <summary>
+    ''' One TrackLPipes and one TrackTPipes per array (1-based, as in ChannelsArray + 1), each on
+    ''' its own copy of the array's detection C-scan, and one TargetUtility for all.
+    ''' </summary>
+    Private MyTargetUtility As TargetUtility
+    Private TrackL() As AutomaticDetection.TrackLPipes
+    Private TrackT() As AutomaticDetection.TrackTPipes
+    Private CScanL(), CScanT() As AutomaticDetection.CScanData
+    'Points of the last GetTargets(TCoord1, TCoord2) and the ids of their targets in order
+    Private TargetIds As New Collection
+    Private TgNpoints As Integer
+    Private TgId(), TgIdChannel() As Integer
+    Private TgDirection() As String
+    Private TgTCoord(), TgLCoord(), TgDepth(), TgPropVel() As Single
+    ''' <summary>
     ''' A value below -100 marks the antenna offset as not yet read. GetMarkerPosition fills it in,
     ''' and StartACQ clears it again.
     ''' </summary>
@@ -639,6 +653,7 @@ Public Class DataManager
     Public Sub SelectSwath(ByVal SwathIndex As Integer)
 
         SelectedSwathIndex = SwathIndex
+        NewDetection = True
 
         If SwathIndex > 0 Then
 
@@ -898,6 +913,7 @@ Public Class DataManager
         ' After the acquisition ends, the view switches to the swath just written.
         ReviewModule.SelectSwath(Swath.IdSwath)
         SelectedSwathIndex = Swath.IdSwath
+        NewDetection = True
 
         StatusAcq = False
 
@@ -1414,16 +1430,123 @@ Public Class DataManager
 
     End Sub
 
+    ''' <summary>
+    ''' Returns how many targets have points in [TCoord1, TCoord2); GetTargetOfIndex reads them.
+    ''' </summary>
     Public Function GetTargets(ByRef TCoord1 As Single, ByRef TCoord2 As Single) As Integer
-
+        GetTargets(TCoord1, TCoord2, TgNpoints, TgId, TgDirection, TgIdChannel, TgTCoord, TgLCoord, TgDepth, TgPropVel)
+        TargetIds.Clear()
+        For I As Integer = 1 To TgNpoints
+            If Not TargetIds.Contains(CStr(TgId(I))) Then TargetIds.Add(TgId(I), CStr(TgId(I)))
+        Next
+        Return TargetIds.Count
     End Function
 
     Public Sub GetTargetOfIndex(ByVal IndexOfTheList As Integer, ByRef Id As Integer, ByRef Direction As String, ByRef nPoints As Integer, ByRef IdChannel() As Integer, ByRef X() As Single, ByRef Y() As Single, ByRef Depth() As Single, ByRef PropVel() As Single)
-
+        Id = TargetIds(IndexOfTheList)
+        nPoints = 0
+        ReDim IdChannel(TgNpoints), X(TgNpoints), Y(TgNpoints), Depth(TgNpoints), PropVel(TgNpoints)
+        For I As Integer = 1 To TgNpoints
+            If TgId(I) = Id Then
+                nPoints = nPoints + 1
+                Direction = TgDirection(I)
+                IdChannel(nPoints) = TgIdChannel(I)
+                X(nPoints) = TgTCoord(I)
+                Y(nPoints) = TgLCoord(I)
+                Depth(nPoints) = TgDepth(I)
+                PropVel(nPoints) = TgPropVel(I)
+            End If
+        Next
+        ReDim Preserve IdChannel(nPoints), X(nPoints), Y(nPoints), Depth(nPoints), PropVel(nPoints)
     End Sub
 
+    ''' <summary>
+    ''' The trackers of each array step over the columns of its detection C-scan (slice 1 of the
+    ''' stored Swath_NNNN\CScan_0A.CScan, or the live one from marker 1 to the last marker) not yet
+    ''' seen, all of them afresh after NewDetection. Returns the Npoints points in [TCoord1, TCoord2).
+    ''' </summary>
     Public Function GetTargets(ByVal TCoord1 As Single, ByVal TCoord2 As Single, ByRef Npoints As Integer, ByRef IdTarget() As Integer, ByRef Direction() As String, ByRef IdChannel() As Integer, ByRef TCoord() As Single, ByRef LCoord() As Single, ByRef Depth() As Single, ByRef PropVel() As Single) As Integer
+        Dim Arr As GPRConfigurationNET.GPR_SYSTEM_ChannelArray
+        Dim CS As CScanData
+        Dim Value() As Int16 = Nothing
+        Dim I, K, C, CampX, StepX, StepY, NMax As Integer
+        Dim XStart As Single
 
+        If NewDetection Then
+            NewDetection = False
+            MyTargetUtility = New TargetUtility
+            AutomaticDetection.DetectionUtility.PropVel = MyVar.StandardPropVel
+            ReDim TrackL(MySystemConfig.ChannelsArray.Count), TrackT(MySystemConfig.ChannelsArray.Count), CScanL(MySystemConfig.ChannelsArray.Count), CScanT(MySystemConfig.ChannelsArray.Count)
+            For I = 1 To MySystemConfig.ChannelsArray.Count
+                TrackL(I) = New AutomaticDetection.TrackLPipes
+                TrackT(I) = New AutomaticDetection.TrackTPipes
+                CScanL(I) = New AutomaticDetection.CScanData
+                CScanT(I) = New AutomaticDetection.CScanData
+                TrackL(I).Init(MyTargetUtility, CScanL(I))
+                TrackT(I).Init(MyTargetUtility, CScanT(I))
+            Next
+        End If
+
+        NMax = 0
+        For I = 1 To MySystemConfig.ChannelsArray.Count
+            Arr = MySystemConfig.ChannelsArray(I - 1)
+            CampX = 0
+            ' Live C-scans are laid out channel by channel, stored ones sweep by sweep.
+            If SelectedSwathIndex = 0 Then
+                If StatusAcq Then Swath.MyData(MyVar.DetectionData).GetCscan(Arr.Polarization, Arr.Freq_MHz, 1, 1, Swath.TrajectoryManager.NMarkers, 0, MyVar.CScanMaxDepth, CampX, XStart, Value)
+                StepX = 1
+                StepY = CampX
+            Else
+                CS = New CScanData
+                CS.FileName = ZonePath & "\Swath_" & Mid(CStr(10000 + SelectedSwathIndex), 2) & "\CScan_0" & CStr(Arr.Id) & ".CScan"
+                If New DXI_In().GetTheWholeCscan(CS) Then
+                    CampX = CS.CampX
+                    Value = CS.J2Buffer
+                End If
+                XStart = Arr.Channels(0).Xs
+                For K = 1 To Arr.Channels.Count - 1
+                    XStart = Math.Min(XStart, Arr.Channels(K).Xs)
+                Next
+                StepX = Arr.Channels.Count
+                StepY = 1
+            End If
+
+            For Each D As AutomaticDetection.CScanData In New AutomaticDetection.CScanData() {CScanL(I), CScanT(I)}
+                D.CampY = Arr.Channels.Count
+                ReDim D.YOffset(D.CampY)
+                For K = 1 To D.CampY
+                    D.YOffset(K) = Arr.Channels(K - 1).Ys
+                Next
+                D.YMin = D.YOffset(1)
+                D.YCell = 0.05
+                If D.CampY > 1 Then D.YCell = Math.Abs(D.YOffset(2) - D.YOffset(1))
+                D.XCell = Arr.Channels(0).XCell
+                D.XStart = XStart
+            Next
+
+            ' TrackLPipes reads column CampX only, so both trackers run once per new column.
+            For C = CScanL(I).CampX + 1 To CampX
+                For K = 1 To Arr.Channels.Count
+                    CScanL(I).SetValue(C, K, Value((C - 1) * StepX + (K - 1) * StepY + 1))
+                    CScanT(I).SetValue(C, K, Value((C - 1) * StepX + (K - 1) * StepY + 1))
+                Next
+                CScanL(I).CampX = C
+                CScanT(I).CampX = C
+                TrackL(I).Exe()
+                TrackT(I).Exe()
+            Next
+            ' Neither tracker lists a C-scan cell twice.
+            NMax = NMax + 2 * CScanL(I).CampX * CScanL(I).CampY
+        Next
+
+        Npoints = 0
+        ReDim IdTarget(NMax), Direction(NMax), IdChannel(NMax), TCoord(NMax), LCoord(NMax), Depth(NMax), PropVel(NMax)
+        For I = 1 To MySystemConfig.ChannelsArray.Count
+            TrackL(I).GetTargets(TCoord1, TCoord2, Npoints, IdTarget, Direction, IdChannel, TCoord, LCoord, Depth, PropVel)
+            TrackT(I).GetTargets(TCoord1, TCoord2, Npoints, IdTarget, Direction, IdChannel, TCoord, LCoord, Depth, PropVel)
+        Next
+        ReDim Preserve IdTarget(Npoints), Direction(Npoints), IdChannel(Npoints), TCoord(Npoints), LCoord(Npoints), Depth(Npoints), PropVel(Npoints)
+        Return Npoints
     End Function
 
 End Class
