@@ -1401,7 +1401,7 @@ Public Class DataManager
             While CurrentRec > 0
 
                 CurrentRec = DxiAcq.GetSweep(CurrentRec, FileNp, NewVersion, IdSweep, ClockCounter, WheelStepCounter, PData)
-                If IdSweep > 0 And IdSweep < MySystemConfig.Channels.Count Then
+                If IdSweep > 0 And IdSweep <= MySystemConfig.Channels.Count Then
                     res = AddSweep(IdSweep, Code, ClockCounter, WheelStepCounter, PData)
                 End If
 
