@@ -162,11 +162,22 @@ Fine:
         Dim Repeat As Integer
         Dim Reduce As Integer
         Dim i As Integer
+        Dim i1, j, j1, k As Integer
 
         Repeat = CInt(CampX1 / CampX)
         Reduce = CInt(CampY / CampY1)
 
+        ' Each row j of J2Buffer (Ys LCoord(j)) takes the larger of its value and the value of the
+        ' other C-scan's row nearest in Ys, at the column covering the same place along X.
         For i = 1 To CampX
+            i1 = Math.Min(CInt((i - 1) * CampX1 / CampX) + 1, CampX1)
+            For j = 1 To CampY
+                j1 = 1
+                For k = 2 To CampY1
+                    If Math.Abs(LCoord1(k) - LCoord(j)) < Math.Abs(LCoord1(j1) - LCoord(j)) Then j1 = k
+                Next k
+                J2Buffer((j - 1) * CampX + i) = Math.Max(J2Buffer((j - 1) * CampX + i), J2Buffer1((j1 - 1) * CampX1 + i1))
+            Next j
         Next i
 
     End Sub
