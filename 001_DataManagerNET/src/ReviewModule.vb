@@ -562,7 +562,7 @@ Module ReviewModule
                 For j = 1 To CampY
                     For l = 1 To CampX
                         J2B_Index = J2B_Index + 1
-                        J2_Index = (l - 1) * CampY + j + J2B_Offset
+                        J2_Index = (IdSampX + l - 2) * CampY + j + J2B_Offset
                         If MyCS.J2Buffer(J2_Index) > J2buffer(J2B_Index) Then
                             J2buffer(J2B_Index) = MyCS.J2Buffer(J2_Index)
                         End If
