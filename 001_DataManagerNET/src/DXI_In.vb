@@ -624,6 +624,10 @@ Public Class DXI_In
         If SwathIn <> IdSwath Or DataIn <> DataType Or X_Min < SXmin Or X_Min > SXmax Or X_Max < SXmin Or X_Max > SXmax Then
             SXmin = X_Min - 5
             SXmax = Math.Max(X_Max, X_Min + 100) ' prima era Xmin + 1000 !
+            ' The buffers take their sample counts from a file of this swath and data type.
+            For ibScan = 1 To Swaths.Count
+                If Swaths.Item(ibScan).DataType = DataType And Swaths.Item(ibScan).IdSwath = IdSwath Then ReadHeader(Swaths.Item(ibScan).FileName)
+            Next
             ReDim BScanDatas(nChannels)
             For ibScan = 1 To nChannels
                 BScanDatas(ibScan) = New BScanData

@@ -195,11 +195,23 @@ Module ReviewModule
         'senza recuperare l'offset della strumentazione (sarà un parametro a parte da gestire da visualizzazione)
         XMin = XOffset(IdChannel)
         X_Cell = XCell(IdChannel)
-        Depth_Cell = DepthCell(IdChannel)
+        Depth_Cell = ChannelDepthCell(IdChannel, DataType)
         DepthMin = 0
-        CampDepth = nSamplers(IdChannel)
+        CampDepth = ChannelSamples(IdChannel, DataType)
 
     End Sub
+    ''' <summary>
+    ''' Detection data (type 4) holds NumLayersForDetection layers over CScanMaxDepth, as the live
+    ''' DXI_Swath.Init sets them; the other types hold the channel's samples.
+    ''' </summary>
+    Private Function ChannelSamples(ByVal IdChannel As Integer, ByVal DataType As Integer) As Integer
+        If DataType = 4 Then Return NumLayersForDetection(IdChannel)
+        Return nSamplers(IdChannel)
+    End Function
+    Private Function ChannelDepthCell(ByVal IdChannel As Integer, ByVal DataType As Integer) As Single
+        If DataType = 4 Then Return CScanMaxDepth / NumLayersForDetection(IdChannel)
+        Return DepthCell(IdChannel)
+    End Function
     Public Function GetSweepFromX(ByVal IdChannel As Integer, ByVal X As Single, ByRef IdSweep As Integer) As Boolean
         Dim i, nFileSwath As Integer
 
@@ -360,20 +372,20 @@ Module ReviewModule
         i2 = System.Math.Max(i2, 1)
         ' Depth indices are clamped to 1..nSamplers. Example: DepthMin 0.1 and DepthCell 0.02 give
         ' sample 6.
-        appd = ((DepthMin) / DepthCell(IdChannel)) + 1
+        appd = ((DepthMin) / ChannelDepthCell(IdChannel, DataType)) + 1
         appd = System.Math.Max(appd, 1)
-        appd = System.Math.Min(appd, nSamplers(IdChannel))
-        l = (((DepthMax) / DepthCell(IdChannel) + 1))
+        appd = System.Math.Min(appd, ChannelSamples(IdChannel, DataType))
+        l = (((DepthMax) / ChannelDepthCell(IdChannel, DataType) + 1))
         l = System.Math.Max(l, 1)
-        l = System.Math.Min(l, nSamplers(IdChannel))
+        l = System.Math.Min(l, ChannelSamples(IdChannel, DataType))
         'Calcola i punti da prendere su Z
         CampDepth = l - appd + 1
         ReDim Depth(CampDepth)
         ' Depth() starts at 0 and is relative to the snapped DepthMin. GetTscan instead adds
         ' DepthMin into each value.
-        DepthMin = (appd - 1) * DepthCell(IdChannel)
+        DepthMin = (appd - 1) * ChannelDepthCell(IdChannel, DataType)
         For i0 = 1 To CampDepth
-            Depth(i0) = ((i0 - 1) * DepthCell(IdChannel))
+            Depth(i0) = ((i0 - 1) * ChannelDepthCell(IdChannel, DataType))
         Next i0
 
 
@@ -853,19 +865,19 @@ Module ReviewModule
 
             If l = 0 Then
                 lBuffer = 0
-                i0 = (DepthMin / DepthCell(IdCh)) + 1
+                i0 = (DepthMin / ChannelDepthCell(IdCh, DataType)) + 1
                 i0 = System.Math.Max(i0, 1)
-                i0 = System.Math.Min(i0, nSamplers(IdCh))
-                i1 = (DepthMax / DepthCell(IdCh)) + 1
+                i0 = System.Math.Min(i0, ChannelSamples(IdCh, DataType))
+                i1 = (DepthMax / ChannelDepthCell(IdCh, DataType)) + 1
                 i1 = System.Math.Max(i1, 1)
-                i1 = System.Math.Min(i1, nSamplers(IdCh))
+                i1 = System.Math.Min(i1, ChannelSamples(IdCh, DataType))
                 CampDepth = (i1 - i0 + 1)
                 ReDim Depth(CampDepth)
-                DepthMin = (i0 - 1) * DepthCell(IdCh)
+                DepthMin = (i0 - 1) * ChannelDepthCell(IdCh, DataType)
                 For l1 = 1 To CampDepth
-                    Depth(l1) = ((l1 - 1) * DepthCell(IdCh)) + DepthMin
+                    Depth(l1) = ((l1 - 1) * ChannelDepthCell(IdCh, DataType)) + DepthMin
                 Next l1
-                ReDim Value(nSamplers(IdCh) * CInt(Channel.Channels.Count))
+                ReDim Value(ChannelSamples(IdCh, DataType) * CInt(Channel.Channels.Count))
             End If
 
             Call DXIin.GetBscanFromBuffer(Path, MySystemConfig, IdSwath, IdCh, DataType, IdSamp, IdSamp, i0, i1, lBuffer, Value)
