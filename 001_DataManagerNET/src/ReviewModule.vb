@@ -166,7 +166,9 @@ Module ReviewModule
         End If
 
         ' Only top-level *.Scan files are listed. Each header is read through the shared DXIin,
-        ' which replaces the header it held before.
+        ' which replaces the header it held before. A new DXIin also lists the files anew for
+        ' the B-scan reader.
+        DXIin = New DXI_In
         FilesInFolder2 = My.Computer.FileSystem.GetFiles(Path, FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")
         FilesScan.Clear()
         For i = 0 To FilesInFolder2.Count - 1
