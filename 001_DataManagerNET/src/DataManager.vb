@@ -292,6 +292,12 @@ Public Class DataManager
 
             End If
 
+        ElseIf SelectedSwathIndex > 0 Then
+
+            ' In review the slice runs to the next marker, which is returned as the live swath does.
+            mRetVal = IdMarker
+            If ReviewModule.GetCscan(IdArray, DataType, IdMarker, IdMarker + 1, DepthMin, DepthMax, Camp_X, Value) = 0 Then mRetVal = IdMarker + 1
+
         End If
 
         Return mRetVal
