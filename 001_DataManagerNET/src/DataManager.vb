@@ -1327,6 +1327,8 @@ Public Class DataManager
         MyVar.SwathToBeProcessed = IdSwath
 
         Call StartACQ()
+        ' The swath's position file gives the replay the clock synchronization of the recording.
+        Swath.TrajectoryManager.RestoreFromFile(MySystemConfig, ZonePath & "\Swath_" & Mid(CStr(10000 + IdSwath), 2) & ".pos")
 
         For I = 0 To FileList.Count - 1
             ReloadThisFile(IdSwath, FileList.Item(I))

@@ -187,8 +187,7 @@ Public Class TrajectoryManager
             LineZero.CurrentDirection = "L"
             LineZero.CurrentInversion = False
             AcqRadarPull = False
-            ' The <SYNCHRO> values are read as plain lines and ignored, so ReferenceTimeStamp
-            ' stays 0 after a restore.
+            ' ReferenceTimeStamp stays 0 when the file has no <SYNCHRO> line.
             ReferenceTimeStamp = 0.0#
             GPSEnabled = False
             NMarkers = 0
@@ -220,6 +219,10 @@ Public Class TrajectoryManager
                 If String_Read = "<UTM_ZONE>" Then
                     Input(NFileR, ZoneUTM)
                     Input(NFileR, HemisphereUTM)
+                End If
+                If String_Read = "<SYNCHRO>" Then
+                    Input(NFileR, ReferenceTimeStamp)
+                    Input(NFileR, ReferenceRadarTimeStamp)
                 End If
             End While
 
