@@ -306,6 +306,12 @@ Public Class DataManager
 
             End If
 
+        ElseIf SelectedSwathIndex > 0 Then
+
+            ' In review the slice runs to the next marker, which is returned as the live swath does.
+            mRetVal = IdMarker
+            If ReviewModule.GetCscan(IdArray, DataType, IdMarker, IdMarker + 1, DepthMin, DepthMax, Camp_X, Value) = 0 Then mRetVal = IdMarker + 1
+
         End If
 
         Return mRetVal
@@ -1337,6 +1343,8 @@ Public Class DataManager
         MyVar.SwathToBeProcessed = IdSwath
 
         Call StartACQ()
+        ' The swath's position file gives the replay the clock synchronization of the recording.
+        Swath.TrajectoryManager.RestoreFromFile(MySystemConfig, ZonePath & "\Swath_" & Mid(CStr(10000 + IdSwath), 2) & ".pos")
 
         For I = 0 To FileList.Count - 1
             ReloadThisFile(IdSwath, FileList.Item(I))
@@ -1417,7 +1425,7 @@ Public Class DataManager
             While CurrentRec > 0
 
                 CurrentRec = DxiAcq.GetSweep(CurrentRec, FileNp, NewVersion, IdSweep, ClockCounter, WheelStepCounter, PData)
-                If IdSweep > 0 And IdSweep < MySystemConfig.Channels.Count Then
+                If IdSweep > 0 And IdSweep <= MySystemConfig.Channels.Count Then
                     res = AddSweep(IdSweep, Code, ClockCounter, WheelStepCounter, PData)
                 End If
 
