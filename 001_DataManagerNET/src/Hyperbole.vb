@@ -84,7 +84,7 @@ Public Class Hyperbole
                 Dist = XTmp
             End If
         Next
-        MyMarker = FindTop(IdSweep, IdSample)
+        MyMarker = FindTop(IdSweep, IdSample, PropVel)
 
         ' The averaged cells are converted back to position and depth and returned through the
         ' ByRef arguments.
@@ -93,7 +93,7 @@ Public Class Hyperbole
 
     End Sub
 
-    Public Function FindTop(ByVal IdSweep As Integer, ByVal IdSample As Integer) As Marker
+    Public Function FindTop(ByVal IdSweep As Integer, ByVal IdSample As Integer, ByRef PropVel As Single) As Marker
 
         Dim NewMarker As Marker
         Dim Retry As Integer
@@ -148,7 +148,7 @@ Public Class Hyperbole
 
             If Dist >= 3 Then
                 'Se sono un borderline cerco la velocità caratteristica
-                Dim X = CSng(ExtimatePropVel(MyChannel, NewMarker.IdSweep, NewMarker.IdSample))
+                PropVel = CSng(ExtimatePropVel(MyChannel, NewMarker.IdSweep, NewMarker.IdSample))
                 Application.DoEvents()
             End If
 
