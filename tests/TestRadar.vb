@@ -101,12 +101,12 @@ Public Module TestRadar
     ''' <summary>
     ''' Runs an acquisition through DataManager as the host does: StartACQ, SynchronizeClock, then
     ''' Cycles cycles of FedSweep on every channel (clock counter +0.01 s, wheel +1 XCell) with a
-    ''' GPS fix every FixEvery cycles (UTM east = X), then EndACQ unless KeepOpen. Pulled (after
-    ''' SetRadarInvertedDirection(True)), the wheel counts down. The other channels take sweeps only
+    ''' GPS fix every FixEvery cycles (UTM east = X; none without Gps), then EndACQ unless KeepOpen.
+    ''' Pulled (after SetRadarInvertedDirection(True)), the wheel counts down. The other channels take sweeps only
     ''' once channel 1 moves forward, so their sweep n is cycle n (of channel 1: cycle n - 1).
     ''' Returns the id of the swath.
     ''' </summary>
-    Public Function RunAcquisition(ByVal DM As DataManager, ByVal Config As GPR_System_Configuration, ByVal Cycles As Integer, Optional ByVal PipeX As Single = Single.NaN, Optional ByVal PipeY As Single = Single.NaN, Optional ByVal PipeDepth As Single = 0.6, Optional ByVal KeepOpen As Boolean = False, Optional ByVal Pulled As Boolean = False) As Integer
+    Public Function RunAcquisition(ByVal DM As DataManager, ByVal Config As GPR_System_Configuration, ByVal Cycles As Integer, Optional ByVal PipeX As Single = Single.NaN, Optional ByVal PipeY As Single = Single.NaN, Optional ByVal PipeDepth As Single = 0.6, Optional ByVal KeepOpen As Boolean = False, Optional ByVal Pulled As Boolean = False, Optional ByVal Gps As Boolean = True) As Integer
         Dim XCell As Single = Config.Channels(0).XCell
         Dim WheelPerCycle As Integer = CInt(XCell / Config.Encoder.WheelStep)
         DM.StartACQ()
@@ -115,7 +115,7 @@ Public Module TestRadar
             For Each Ch As GPR_SYSTEM_Channel In Config.Channels
                 DM.AddSweep(Ch.Id, 0, Clock0 + C * 1000, 30000 + If(Pulled, -C, C) * WheelPerCycle, FedSweep(Config, Ch, C, PipeX, PipeY, PipeDepth))
             Next
-            If C Mod FixEvery = 0 Then DM.AddUTMPositionPoint(GpsTime0 + C * 0.01, 500000 + C * CDbl(XCell), 4500000, 100, 32, True, "")
+            If Gps AndAlso C Mod FixEvery = 0 Then DM.AddUTMPositionPoint(GpsTime0 + C * 0.01, 500000 + C * CDbl(XCell), 4500000, 100, 32, True, "")
         Next
         RunAcquisition = DM.GetIdCurrentSwath()
         If Not KeepOpen Then DM.EndACQ()
