@@ -1,0 +1,164 @@
+Imports System.IO
+Imports GPRConfigurationNET
+Imports DataManagerNET
+
+Public Class PositioningTests
+
+    ' A street starting at (100, 200) and heading (0.6, 0.8); L runs to its left, along (-0.8, 0.6).
+    Private ReadOnly StreetX As Double() = {0, 100, 130}
+    Private ReadOnly StreetY As Double() = {0, 200, 240}
+    Private ReadOnly StreetZ As Double() = {0, 0, 0}
+
+    <Fact>
+    Public Sub PositionOnTheStreetGridByTheWheel()
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1, 64)
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        Dim X0, Y0, Z0, VX, VY, VZ As Double, GX(), GY(), GZ() As Double
+        Dim Direction As String = "", N As Integer, Inverted, Modified As Boolean, TCoord, LCoord As Single
+        Dim T(), X(), Y(), Z() As Double, UtmZone As Integer, North As Boolean
+        DM.EnableInternalPositioning(True)
+        DM.SetLineZero(2, StreetX, StreetY, StreetZ)
+        DM.DefineGrid(10, 3, 1, 0.5)
+        DM.GetGridTrajectory(13, Direction, N, GX, GY, GZ)
+        DM.SetNewGridTrajectory("T", False, 2, 0.5, X0, Y0, Z0, VX, VY, VZ)
+        DM.SetDirection("l")
+        RunAcquisition(DM, Config, 51, Gps:=False)
+
+        ' The wheel ran 1 m along grid line 13 (L 0.5) from T 2: its points 21 to 31, 0.1 m apart.
+        DM.GetTrajectory(N, T, X, Y, Z, UtmZone, North)
+        Assert.Equal(100.8, X0, 3)
+        Assert.Equal({GX(21), GY(21), GX(31), GY(31)}.Select(Function(V) Math.Round(V, 3)), {X(1), Y(1), X(N), Y(N)}.Select(Function(V) Math.Round(V, 3)))
+
+        ' Moved onto cross line T 4, inverted and 2 m long: from L 0 to L -2.
+        Assert.Equal(0, DM.ApplyNewGridTrajectoryToCurrentSwath("T", True, 4, 0, 2))
+        DM.GetTrajectory(N, T, X, Y, Z, UtmZone, North)
+        Assert.Equal({102.4, 203.2, 104.0, 202.0}, {X(1), Y(1), X(N), Y(N)}.Select(Function(V) Math.Round(V, 3)))
+        DM.GetCurrentSwathInfo(True, Direction, Inverted, TCoord, LCoord, Modified)
+        Assert.Equal(("L", False, 2.0F, 0.5F, True), (Direction, Inverted, TCoord, LCoord, Modified))
+        DM.GetCurrentSwathInfo(False, Direction, Inverted, TCoord, LCoord, Modified)
+        Assert.Equal(("T", True, 4.0F, 0.0F, True), (Direction, Inverted, TCoord, LCoord, Modified))
+
+        Assert.Equal(0, DM.RestoreCurrentSwathInfo())
+        DM.GetTrajectory(N, T, X, Y, Z, UtmZone, North)
+        Assert.Equal({GX(21), GY(21), GX(31), GY(31)}.Select(Function(V) Math.Round(V, 3)), {X(1), Y(1), X(N), Y(N)}.Select(Function(V) Math.Round(V, 3)))
+        DM.GetCurrentSwathInfo(False, Direction, Inverted, TCoord, LCoord, Modified)
+        Assert.Equal(("L", False, 2.0F, 0.5F, False), (Direction, Inverted, TCoord, LCoord, Modified))
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+    <Fact>
+    Public Sub GridLinesFollowTheStreetAtTheirSteps()
+        Dim DM As New DataManager
+        Dim Direction As String = "", N As Integer, X(), Y(), Z() As Double
+        DM.SetLineZero(2, StreetX, StreetY, StreetZ)
+        ' Cross lines at T 0 to 10 every 1 m (1 to 11), then lines along at L 0 to 3 every 0.5 m (12 to 18).
+        Assert.Equal(18, DM.DefineGrid(10, 3, 1, 0.5))
+
+        DM.GetGridTrajectory(4, Direction, N, X, Y, Z)
+        Assert.Equal(("T", 31), (Direction, N))
+        Assert.Equal({101.8, 202.4, 101.72, 202.46, 99.4, 204.2}, {X(1), Y(1), X(2), Y(2), X(31), Y(31)}.Select(Function(V) Math.Round(V, 3)))
+
+        DM.GetGridTrajectory(14, Direction, N, X, Y, Z)
+        Assert.Equal("L", Direction)
+        Assert.Equal({99.2, 200.6, 99.26, 200.68}, {X(1), Y(1), X(2), Y(2)}.Select(Function(V) Math.Round(V, 3)))
+    End Sub
+
+    <Fact>
+    Public Sub InvertedTrajectoriesRunBackFromTheirStart()
+        Dim DM As New DataManager
+        Dim X, Y, Z, VX, VY, VZ As Double
+        DM.SetLineZero(2, StreetX, StreetY, StreetZ)
+
+        DM.SetNewGridTrajectory("L", True, 10, 0.5, X, Y, Z, VX, VY, VZ)
+        Assert.Equal({105.6, 208.3, -0.6, -0.8}, {X, Y, VX, VY}.Select(Function(V) Math.Round(V, 4)))
+        DM.SetNewGridTrajectory("T", True, 2, 3, X, Y, Z, VX, VY, VZ)
+        Assert.Equal({98.8, 203.4, 0.8, -0.6}, {X, Y, VX, VY}.Select(Function(V) Math.Round(V, 4)))
+    End Sub
+
+    <Fact>
+    Public Sub PosFileKeepsItsFirstVersionUntilRestored()
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1, 64)
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        Dim N As Integer, T(), X(), Y(), Z() As Double, UtmZone As Integer, North As Boolean
+        ' The default zero line runs along X from the origin.
+        DM.EnableInternalPositioning(True)
+        Dim Pos As String = Path.Combine(Zone, "Swath_" & RunAcquisition(DM, Config, 51, Gps:=False).ToString("0000") & ".pos")
+        Dim Original As String = File.ReadAllText(Pos)
+
+        DM.ApplyNewGridTrajectoryToCurrentSwath("L", False, 0, 1, 3)
+        DM.ApplyNewGridTrajectoryToCurrentSwath("T", True, 5, 0, 2)
+        Assert.Equal(Original, File.ReadAllText(Pos & "_0"))
+        Assert.Equal({"<INVERTED DIRECTION>", "<T DIRECTION>", "5,0"}, File.ReadAllLines(Pos).Skip(2).Take(4).Where(Function(L) L <> "<T/L COORDINATES>"))
+        DM.GetTrajectory(N, T, X, Y, Z, UtmZone, North)
+        Assert.Equal({5.0, 0.0, 5.0, -2.0}, {X(1), Y(1), X(N), Y(N)}.Select(Function(V) Math.Round(V, 4)))
+
+        Assert.Equal(0, DM.RestoreCurrentSwathInfo())
+        Assert.Equal(Original, File.ReadAllText(Pos))
+        Assert.False(File.Exists(Pos & "_0"))
+        Assert.Equal(2, DM.RestoreCurrentSwathInfo())
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+    <Fact>
+    Public Sub VelocityToolsOnTheLiveSwath()
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1)
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        Dim Ch As GPR_SYSTEM_Channel = Config.GetChannel(1)
+        ' A pipe across the swath at X 1 m, 0.3 m deep, in soil of the radar's 1e8 m/s.
+        RunAcquisition(DM, Config, 101, PipeX:=1.0, PipeDepth:=0.3, KeepOpen:=True)
+
+        ' The point at sample 39: 10 cells aside, its echo at 1e8 m/s is sqrt(0.2^2 + Z0^2) - Z0 deeper.
+        Dim Camp As Integer, DeltaX(), DeltaDepth() As Single, Z0 As Single = 38 * Ch.YCell
+        DM.SetPoint(1, 1.0, 0.3)
+        DM.GetHyperbole(100000000.0F, Camp, DeltaX, DeltaDepth)
+        Assert.Equal(10.0F, DeltaX(10))
+        Assert.Equal((Math.Sqrt(0.2 ^ 2 + Z0 ^ 2) - Z0) / Ch.YCell, DeltaDepth(10), 2)
+
+        Dim X As Single = 0.96F, Depth As Single = 0.3F, PropVel As Single = 0
+        DM.GetTopHyperbole(1, X, Depth, PropVel)
+        Assert.InRange(X, 0.98F, 1.02F)
+        Assert.InRange(Depth, 0.29F, 0.33F)
+        Assert.InRange(PropVel, 95000000.0F, 105000000.0F)
+
+        Dim CampX, CampDepth As Integer, XMin, XCell, DepthMin, DepthCell As Single
+        DM.SetPropvel(120000000.0F)
+        Assert.Equal(120000000.0F, DM.GetPropvel())
+        DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
+        Assert.Equal(Ch.YTimeCell * 60000000.0F, DepthCell, 6)
+
+        ' All the weight on the second channel, from the surface down.
+        Dim XA1 As Single = 0.2F, XB1 As Single = 1.8F, XA2 As Single = 0.2F, XB2 As Single = 1.8F
+        Dim Depth1(), Depth2() As Single, Fused(), Second() As Int16
+        DM.SetFusionProfile(1, {0, 0}, {0, 0})
+        DM.GetBscan(1, 2, 2, XA1, XB1, 0, 1, CampX, CampDepth, Depth1, Fused)
+        DM.GetBscan(2, 2, XA2, XB2, 0, 1, CampX, CampDepth, Depth2, Second)
+        Assert.Equal(Second.Skip(1).Take(CampX * CampDepth), Fused.Skip(1).Take(CampX * CampDepth))
+
+        DM.EndACQ()
+        DM.SetPropvel(90000000.0F)
+        DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
+        Assert.Equal(Ch.YTimeCell * 45000000.0F, DepthCell, 6)
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+    <Fact>
+    Public Sub TopHyperboleEstimatesTheVelocityOfTheSoil()
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1)
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        ' Sweeps made with 1.25 times the radar's depth cell: the pipe echoes as in soil of 1.25e8 m/s.
+        For Each Ch As GPR_SYSTEM_Channel In Config.Channels
+            Ch.YCell *= 1.25F
+        Next
+        RunAcquisition(DM, Config, 101, PipeX:=1.0, PipeDepth:=0.3)
+
+        Dim X As Single = 0.96F, Depth As Single = 0.24F, PropVel As Single = 0
+        DM.GetTopHyperbole(1, X, Depth, PropVel)
+        Assert.InRange(PropVel, 119000000.0F, 131000000.0F)
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+End Class
