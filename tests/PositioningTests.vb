@@ -60,8 +60,8 @@ Public Class PositioningTests
         Assert.Equal({101.8, 202.4, 101.72, 202.46, 99.4, 204.2}, {X(1), Y(1), X(2), Y(2), X(31), Y(31)}.Select(Function(V) Math.Round(V, 3)))
 
         DM.GetGridTrajectory(14, Direction, N, X, Y, Z)
-        Assert.Equal("L", Direction)
-        Assert.Equal({99.2, 200.6, 99.26, 200.68}, {X(1), Y(1), X(2), Y(2)}.Select(Function(V) Math.Round(V, 3)))
+        Assert.Equal(("L", 101), (Direction, N))
+        Assert.Equal({99.2, 200.6, 99.26, 200.68, 105.2, 208.6}, {X(1), Y(1), X(2), Y(2), X(101), Y(101)}.Select(Function(V) Math.Round(V, 3)))
     End Sub
 
     <Fact>

@@ -455,7 +455,7 @@ Public Class LineZero
                         I = I + 1
                     End If
                 End If
-                Temp = Temp + 0.1F
+                Id = Id + 1 : Temp = Id * 0.1F
             Loop
             NPoints = Traiettoria.Count()
             ReDim XUTM(NPoints), YUTM(NPoints), ZUTM(NPoints)
