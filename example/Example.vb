@@ -89,13 +89,16 @@ Module Example
         Dm.GetCscan(IdArray, 1, 3, 1, NMarkers, 0.3, 1.0, CampXC, CScan)
         Console.WriteLine("C-scan, array {0} migrated 0.3 to 1.0 m: {1} sweeps x {2} channels", IdArray, CampXC, Config.ChannelsArray(0).Channels.Count)
 
-        Dim NPoints As Integer = 0
-        Dim IdTarget(1000) As Integer, Direction(1000) As String, IdChannel(1000) As Integer
-        Dim TCoord(1000), LCoord(1000), TDepth(1000), TPropVel(1000) As Single
-        Dim Result As Integer = Dm.GetTargets(0, CSng(SwathLength), NPoints, IdTarget, Direction, IdChannel, TCoord, LCoord, TDepth, TPropVel)
-        Console.WriteLine("GetTargets returned {0}, {1} target points", Result, NPoints)
-        For I As Integer = 1 To NPoints
-            Console.WriteLine("  target {0} ({1}): X {2:0.00} m, Y {3:0.00} m, depth {4:0.00} m", IdTarget(I), Direction(I), TCoord(I), LCoord(I), TDepth(I))
+        ' Targets of the whole swath: one line per target, from its points.
+        Dim NTargets As Integer = Dm.GetTargets(0, CSng(SwathLength))
+        Console.WriteLine("GetTargets: {0} targets", NTargets)
+        For I As Integer = 1 To NTargets
+            Dim Id, NPoints As Integer, Direction As String = Nothing
+            Dim IdChannel() As Integer = Nothing, TX() As Single = Nothing, TY() As Single = Nothing, TDepth() As Single = Nothing, TPropVel() As Single = Nothing
+            Dm.GetTargetOfIndex(I, Id, Direction, NPoints, IdChannel, TX, TY, TDepth, TPropVel)
+            Dim P = Enumerable.Range(1, NPoints)
+            Console.WriteLine("  target {0} ({1}): {2} points, X {3:0.00} to {4:0.00} m, Y {5:0.00} to {6:0.00} m, depth {7:0.00} to {8:0.00} m", Id, Direction, NPoints,
+                              P.Min(Function(k) TX(k)), P.Max(Function(k) TX(k)), P.Min(Function(k) TY(k)), P.Max(Function(k) TY(k)), P.Min(Function(k) TDepth(k)), P.Max(Function(k) TDepth(k)))
         Next
 
         Diagnostic.Hide()
