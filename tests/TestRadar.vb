@@ -79,11 +79,17 @@ Public Module TestRadar
     Public Const Clock0 As Integer = 1000000
     Public Const GpsTime0 As Double = 36000
     Public Const FixEvery As Integer = 20
+    ' The pipe along the swath enters it past the first 128 sweeps (CalibrationCamp), in which the
+    ' running background and gain of the processing take in every sweep (after them every 10th),
+    ' and lies deeper than the pipe across, whose echo stays in the gain at its own depth.
+    Public Const PipeYFromX As Single = 2.7
+    Public Const PipeYDepth As Single = 1.2
 
     ''' <summary>
     ''' The sweep that RunAcquisition feeds channel Ch in cycle C (at X = Xs + C * XCell). A pipe
-    ''' across the swath at PipeX gives a hyperbola in every channel; a pipe along the swath at
-    ''' PipeY shows at one depth in the channels within 0.6 channel spacing of it. NaN: no such pipe.
+    ''' across the swath at PipeX, PipeDepth deep, gives a hyperbola in every channel; a pipe along
+    ''' the swath at PipeY, PipeYDepth deep, shows in the channels within 0.6 channel spacing of it
+    ''' from X = PipeYFromX on. NaN: no such pipe.
     ''' </summary>
     Public Function FedSweep(ByVal Config As GPR_System_Configuration, ByVal Ch As GPR_SYSTEM_Channel, ByVal C As Integer, Optional ByVal PipeX As Single = Single.NaN, Optional ByVal PipeY As Single = Single.NaN, Optional ByVal PipeDepth As Single = 0.6) As Int16()
         Dim Pipes As New List(Of PointF)
@@ -92,8 +98,8 @@ Public Module TestRadar
             Pipes.Add(New PointF(CSng(DirectSample + R / Ch.YCell), CSng(1.5 * (PipeDepth / R) ^ 2)))
         End If
         Dim A As GPR_SYSTEM_ChannelArray = Config.ChannelsArray.Cast(Of GPR_SYSTEM_ChannelArray).First(Function(CA) CA.Channels.Contains(Ch))
-        If Not Single.IsNaN(PipeY) AndAlso Math.Abs(Ch.Ys - PipeY) < 0.6 * Math.Abs(A.Channels(A.Channels.Count - 1).Ys - A.Channels(0).Ys) / Math.Max(A.Channels.Count - 1, 1) Then
-            Pipes.Add(New PointF(DirectSample + PipeDepth / Ch.YCell, 1.5))
+        If Not Single.IsNaN(PipeY) AndAlso Ch.Xs + C * Ch.XCell >= PipeYFromX AndAlso Math.Abs(Ch.Ys - PipeY) < 0.6 * Math.Abs(A.Channels(A.Channels.Count - 1).Ys - A.Channels(0).Ys) / Math.Max(A.Channels.Count - 1, 1) Then
+            Pipes.Add(New PointF(DirectSample + PipeYDepth / Ch.YCell, 1.5))
         End If
         Return MakeSweep(Ch.NSamples, CSng(1 / (Ch.Freq_MHz * 1000000.0 * Ch.YTimeCell)), DirectSample, Ch.Id * 100000 + C, Pipes.ToArray())
     End Function
