@@ -11,11 +11,12 @@ Public Class AcquisitionTests
         Dim DM As DataManager = NewDataManager(Config, Zone)
         Assert.Equal(1, RunAcquisition(DM, Config, 200, PipeX:=2.0F, KeepOpen:=True))
 
-        ' The raw B-scan of channel 1 at X = 1 is the sweep fed in cycle 50.
-        Dim XMin As Single = 1, XMax As Single = 1, CampX, CampDepth As Integer
+        ' The raw B-scan of channel 1 from X = 1 and 0.5 m deep is the sweeps fed from cycle 50 on,
+        ' from sample 65 (0.5 m) to the last.
+        Dim XMin As Single = 1, XMax As Single = 1.1, CampX, CampDepth As Integer
         Dim Depth() As Single = Nothing, Value() As Short = Nothing
-        DM.GetBscan(1, 1, XMin, XMax, 0, 2, CampX, CampDepth, Depth, Value)
-        Assert.Equal(FedSweep(Config, Config.GetChannel(1), 50, PipeX:=2.0F), Value)
+        DM.GetBscan(1, 1, XMin, XMax, 0.5, 2, CampX, CampDepth, Depth, Value)
+        Assert.Equal(Enumerable.Range(50, CampX).SelectMany(Function(C) FedSweep(Config, Config.GetChannel(1), C, PipeX:=2.0F).Skip(65)).Prepend(0S), Value)
 
         ' The detection level of an HH channel marks the layer from 0.5 to 1 m near X = 2 only.
         XMin = 0 : XMax = 4
@@ -29,7 +30,7 @@ Public Class AcquisitionTests
         For DataType As Integer = 1 To 4
             Dim XCell, DepthMin, DepthCell As Single
             DM.GetBscanInfo(5, DataType, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
-            Assert.InRange(CampX, 190, 199)
+            Assert.InRange(CampX, 190, 200)
         Next
         Assert.Equal(0, DM.GetCscan(2, 1, 1, 1, 2, 0, 2, CampX, Value))
         Assert.InRange(CampX, 19, 20)
@@ -63,17 +64,33 @@ Public Class AcquisitionTests
 
     <Fact>
     Public Sub PulledAcquisition()
-        ' Pulled, the Ys change sign, so the channels of each array come in descending Ys, and the
-        ' wheel counts down while the radar goes forward.
+        ' Pulled, the Xs and Ys change sign, so the channels of each array come in descending Ys
+        ' and lie 0.25 m behind the wheel, and the wheel counts down while the radar goes forward.
         Dim Config As GPR_System_Configuration = TwoArrayConfiguration()
+        For Each A As GPR_SYSTEM_Antenna In Config.Antennas
+            A.Xs = 0.25
+        Next
+        Config.SetGeometry()
         Dim Zone As String = Nothing
         Dim DM As DataManager = NewDataManager(Config, Zone)
         DM.SetRadarInvertedDirection(True)
         RunAcquisition(DM, Config, 60, KeepOpen:=True, Pulled:=True)
         Dim XMin, XMax, CursorX As Single
         DM.GetCurrentX(1, 1, XMin, XMax, CursorX)
-        Assert.Equal(1.18F, CursorX, 3)
+        Assert.Equal(0.93F, CursorX, 3)
+        Assert.Equal(1.18F, DM.GetMarkerPosition(), 3)
         Assert.True(DM.AmIGoingForward())
+
+        ' Every channel's first sweep is the one fed in cycle 0, and a sweep keeps its code.
+        Dim CampX, CampDepth, IdChannel, Code, Clock, Wheel As Integer, Depth() As Single = Nothing, Value() As Short = Nothing
+        For Each Ch As GPR_SYSTEM_Channel In Config.Channels
+            XMin = -9 : XMax = -9
+            DM.GetBscan(Ch.Id, 1, XMin, XMax, 0, 9, CampX, CampDepth, Depth, Value)
+            Assert.Equal(FedSweep(Config, Ch, 0), Value)
+        Next
+        DM.AddSweep(1, 5, Clock0 + 60000, 30000 - 600, FedSweep(Config, Config.GetChannel(1), 60))
+        DM.GetLastSweep(1, IdChannel, Code, Clock, Wheel, Value)
+        Assert.Equal(5, Code)
         DM.EndACQ()
         Directory.Delete(Path.GetDirectoryName(Zone), True)
     End Sub

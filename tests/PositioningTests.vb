@@ -48,6 +48,27 @@ Public Class PositioningTests
     End Sub
 
     <Fact>
+    Public Sub MarkersThroughTheBendOfAStreet()
+        ' Without GPS, along a street from (451200, 5012600) that turns from heading (0.8, 0.6) to
+        ' (0.28, 0.96) after 6 m, the markers (every 2 cycles) lie 0.04 m apart through the
+        ' rounded corner, and GetMarker answers at the start of the swath.
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1, 64)
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        Dim N, MarkerId, SweepsBetweenMarkers As Integer, CoeffDistance As Single
+        Dim T(), X(), Y(), Z() As Double, UtmZone As Integer, North As Boolean
+        DM.EnableInternalPositioning(True)
+        DM.SetLineZero(3, {0, 451200, 451204.8, 451207.04}, {0, 5012600, 5012603.6, 5012611.28}, {0, 0, 0, 0})
+        RunAcquisition(DM, Config, 400, KeepOpen:=True, Gps:=False)
+        DM.GetTrajectory(N, T, X, Y, Z, UtmZone, North)
+        Assert.All(Enumerable.Range(2, N - 2), Sub(I) Assert.InRange(Math.Sqrt((X(I) - X(I - 1)) ^ 2 + (Y(I) - Y(I - 1)) ^ 2), 0.039, 0.041))
+        DM.GetMarker(1, 0, MarkerId, CoeffDistance, SweepsBetweenMarkers)
+        Assert.Equal((1, 0.0F), (MarkerId, CoeffDistance))
+        DM.EndACQ()
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+    <Fact>
     Public Sub GridLinesFollowTheStreetAtTheirSteps()
         Dim DM As New DataManager
         Dim Direction As String = "", N As Integer, X(), Y(), Z() As Double
@@ -129,19 +150,33 @@ Public Class PositioningTests
         DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
         Assert.Equal(Ch.YTimeCell * 60000000.0F, DepthCell, 6)
 
-        ' All the weight on the second channel, from the surface down.
-        Dim XA1 As Single = 0.2F, XB1 As Single = 1.8F, XA2 As Single = 0.2F, XB2 As Single = 1.8F
-        Dim Depth1(), Depth2() As Single, Fused(), Second() As Int16
-        DM.SetFusionProfile(1, {0, 0}, {0, 0})
-        DM.GetBscan(1, 2, 2, XA1, XB1, 0, 1, CampX, CampDepth, Depth1, Fused)
-        DM.GetBscan(2, 2, XA2, XB2, 0, 1, CampX, CampDepth, Depth2, Second)
-        Assert.Equal(Second.Skip(1).Take(CampX * CampDepth), Fused.Skip(1).Take(CampX * CampDepth))
-
+        ' All the weight on the first channel down to 0.5 m, on the second from 0.51 m, live and
+        ' stored.
+        DM.SetFusionProfile(3, {0, 0, 0.5, 0.51}, {0, 1, 1, 0})
+        AssertFusedAtHalfAMetre(DM)
         DM.EndACQ()
         DM.SetPropvel(90000000.0F)
         DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
         Assert.Equal(Ch.YTimeCell * 45000000.0F, DepthCell, 6)
+        AssertFusedAtHalfAMetre(DM)
         Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+    ''' <summary>
+    ''' The fusion of channels 1 and 2 (processed, X 0.2 to 1.8 m, from 0.25 m down) is channel 1
+    ''' down to 0.5 m and channel 2 from 0.51 m on.
+    ''' </summary>
+    Private Sub AssertFusedAtHalfAMetre(ByVal DM As DataManager)
+        Dim B(2)() As Int16, CampX, CampDepth As Integer, Depth() As Single = Nothing, XMin, XCell, DepthMin, DepthCell As Single
+        DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
+        For Ch As Integer = 0 To 2
+            Dim XA As Single = 0.2F, XB As Single = 1.8F
+            If Ch = 0 Then DM.GetBscan(1, 2, 2, XA, XB, 0.25, 1, CampX, CampDepth, Depth, B(0)) Else DM.GetBscan(Ch, 2, XA, XB, 0.25, 1, CampX, CampDepth, Depth, B(Ch))
+        Next
+        For K As Integer = 1 To CampX * CampDepth
+            Dim D As Single = (CInt(0.25F / DepthCell) + (K - 1) Mod CampDepth) * DepthCell
+            If D <= 0.5 Or D >= 0.51 Then Assert.Equal(B(If(D <= 0.5, 1, 2))(K), B(0)(K))
+        Next
     End Sub
 
     <Fact>

@@ -47,18 +47,18 @@ Public Class ReviewTests
         Assert.Equal({1, 2}, Ids.ToArray())
         Assert.Equal(2, DM.GetLastIdSwath())
 
-        ' Swath 2: the raw B-scan is the fed sweeps 1 to 59 of channel 4, the detection level has
-        ' 57 sweeps of 4 layers, and the trajectory, the end of the swath and the detection C-scan
+        ' Swath 2: the raw B-scan is the fed sweeps 0 to 59 of channel 4, the detection level has
+        ' 58 sweeps of 4 layers, and the trajectory, the end of the swath and the detection C-scan
         ' of the HH array (the pipe at X = 0.7) are those of swath 2.
         Dim Raw As New List(Of Short) From {0}
-        For C As Integer = 1 To 59
+        For C As Integer = 0 To 59
             Raw.AddRange(FedSweep(Config, Config.GetChannel(4), C, PipeX:=0.7F).Skip(1))
         Next
         Assert.Equal(Raw, Reviewed(1)(0))
-        Assert.Equal(57 * 4 + 1, Reviewed(1)(3).Length)
+        Assert.Equal(58 * 4 + 1, Reviewed(1)(3).Length)
         Dim CampX, CampDepth As Integer, XMin, XCell, DepthMin, DepthCell As Single
         DM.GetBscanInfo(4, 4, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
-        Assert.Equal({57, 4}, {CampX, CampDepth})
+        Assert.Equal({58, 4}, {CampX, CampDepth})
         Dim NMarkers, UtmZone As Integer, North As Boolean, T(), XUtm(), YUtm(), ZUtm() As Double
         DM.GetTrajectory(NMarkers, T, XUtm, YUtm, ZUtm, UtmZone, North)
         Assert.Equal(4, NMarkers)
@@ -158,7 +158,7 @@ Public Class ReviewTests
     <Fact>
     Public Sub SynthScanFusesByYs()
         ' The VV array (4 channels at Ys 0, 0.1, 0.2, 0.3) is the base; the HH array (3 channels
-        ' at Ys 0, 0.3, 0.6) marks the pipe, its first row one column later. Each row takes the
+        ' at Ys 0, 0.3, 0.6) marks the pipe. Each row takes the
         ' larger of its value and that of the HH row nearest in Ys (rows 1, 1, 2, 2), at the same
         ' place along X.
         Dim Config As New GPR_System_Configuration

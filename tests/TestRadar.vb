@@ -108,8 +108,8 @@ Public Module TestRadar
     ''' Runs an acquisition through DataManager as the host does: StartACQ, SynchronizeClock, then
     ''' Cycles cycles of FedSweep on every channel (clock counter +0.01 s, wheel +1 XCell) with a
     ''' GPS fix every FixEvery cycles (UTM east = X; none without Gps), then EndACQ unless KeepOpen.
-    ''' Pulled (after SetRadarInvertedDirection(True)), the wheel counts down. The other channels take sweeps only
-    ''' once channel 1 moves forward, so their sweep n is cycle n (of channel 1: cycle n - 1).
+    ''' Pulled (after SetRadarInvertedDirection(True)), the wheel counts down. Sweep n of every
+    ''' channel is cycle n - 1.
     ''' Returns the id of the swath.
     ''' </summary>
     Public Function RunAcquisition(ByVal DM As DataManager, ByVal Config As GPR_System_Configuration, ByVal Cycles As Integer, Optional ByVal PipeX As Single = Single.NaN, Optional ByVal PipeY As Single = Single.NaN, Optional ByVal PipeDepth As Single = 0.6, Optional ByVal KeepOpen As Boolean = False, Optional ByVal Pulled As Boolean = False, Optional ByVal Gps As Boolean = True) As Integer

@@ -932,9 +932,9 @@ Friend Class ACQ_Channel
         MaxDistance = MaxDistance + XOffset - OldCurrentX
 
         ' Only channel 1 updates the direction and the new-sweep flag on the shared scan. Other
-        ' channels read them.
+        ' channels read them. The first sweep goes forward.
         If IdChannel = 1 Then
-            MyScan.GoingForward = (MaxDistance > RealTimeX)
+            MyScan.GoingForward = (MaxDistance > RealTimeX) Or (CurrentX < -1000000)
             ' Compares the previous RealTimeX, before it is overwritten below.
             MyScan.NewSweepEnabled = (RealTimeX > CurrentX)
         End If

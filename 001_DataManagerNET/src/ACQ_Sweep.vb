@@ -129,13 +129,13 @@ Class ACQ_Sweep
         ReDim MigratedData(Camp)
     End Sub
     ''' <summary>
-    ''' The Code parameter shadows the field and is stored in MarkerCode. J2Buffer must hold at
+    ''' The Code parameter shadows the field and is stored in Me.Code. J2Buffer must hold at
     ''' least Camp + 1 elements, and its index 0 is ignored.
     ''' </summary>
     Public Sub Data_NewValue(ByRef Clock_Counter As Integer, ByRef Time_Stamp As Single, ByRef Code As Integer, ByRef Wheel_Counter As Integer, ByRef Xs As Single, ByRef Y_Offset As Single, ByRef J2Buffer() As Short)
         ClockCounter = Clock_Counter
         TimeStamp = Time_Stamp
-        MarkerCode = Code
+        Me.Code = Code
         WheelCounter = Wheel_Counter
         X = Xs
         YOffset = Y_Offset

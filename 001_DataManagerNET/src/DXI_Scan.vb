@@ -193,7 +193,7 @@ Friend Class DXI_Scan
             GetData = -1
             If (IdSweep >= Channels(IdChannel).IdSweepMin) And (IdSweep <= Channels(IdChannel).IdSweepMax) Then
                 Index = Math.Max(IdSweep - Channels(IdChannel).IdSweepMin + 1, 1)
-                IdRec = Channels(IdChannel).NRec(Index)
+                IdRec = Channels(IdChannel).NRec(Index) + (IdSample1 - 1)
                 GetData = 1
                 For I = IdSample1 To IdSample2
                     If (NoData Or MaxCamp < 1) Then

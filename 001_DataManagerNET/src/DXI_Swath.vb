@@ -218,9 +218,8 @@ Class DXI_Swath
                     ScanConsider.GetData(IdChannel, I, IdSample1, IdSample2, 0, Sweep)
                 End If
             Next
-            ' The slot at IdOffset receives element 0 of the sweep, and the samples follow
-            ' from IdOffset + 1. IdOffset is ByVal, so the caller's offset does not advance.
-            J2Buffer(IdOffset) = Sweep(0)
+            ' The samples follow from IdOffset + 1. IdOffset is ByVal, so the caller's offset
+            ' does not advance.
             Select Case SynthType
                 Case 0
                     For J = 1 To TotSweep
@@ -327,6 +326,7 @@ Class DXI_Swath
         Dim Depth2() As Single
         Dim IdSampleStart1 As Integer
         Dim IdSampleStart2 As Integer
+        Dim IdSample1 As Integer
         Dim IdSample As Integer
         Dim J As Integer
         Dim J2Buffer1() As Short
@@ -371,6 +371,7 @@ Class DXI_Swath
             Next
             I = 0
             ReDim J2Buffer(CampX * CampDepth)
+            IdSample1 = Max(DepthMin / Me.DepthCell(IdChannel1) + 1, 1)
             For J = 1 To CampX
                 IdSampleStart1 = (J + Offset1 - 1) * CampDepth
                 IdSampleStart2 = (J + Offset2 - 1) * CampDepth
@@ -378,10 +379,10 @@ Class DXI_Swath
                     IdSampleStart1 += 1
                     IdSampleStart2 += 1
                     I += 1
-                    ' CFusion1 and CFusion2 weight the two channels per depth sample. The
-                    ' output holds CampDepth samples for each column in turn, and the depth
-                    ' axis comes from channel 1.
-                    J2Buffer(I) = CFusion1(IdSample) * J2Buffer1(IdSampleStart1) + CFusion2(IdSample) * J2Buffer2(IdSampleStart2)
+                    ' CFusion1 and CFusion2 weight the two channels per depth sample, from the
+                    ' window's first sample. The output holds CampDepth samples for each column
+                    ' in turn, and the depth axis comes from channel 1.
+                    J2Buffer(I) = CFusion1(IdSample1 + IdSample - 1) * J2Buffer1(IdSampleStart1) + CFusion2(IdSample1 + IdSample - 1) * J2Buffer2(IdSampleStart2)
                 Next
             Next
         End If

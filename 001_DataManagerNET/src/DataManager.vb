@@ -1133,14 +1133,15 @@ Public Class DataManager
         If Not (MySystemConfig Is Nothing) Then
 
 
-            ' The offset is taken once, from Xs of the channel with Id 1. The marker position is
-            ' then channel 1's cursor X minus that offset. Example: cursor 2.5 and Xs 0.4 give
-            ' 2.1.
+            ' The offset is taken once, from Xs of the channel with Id 1 as the swath has it
+            ' (mirrored when pulled). The marker position is then channel 1's cursor X minus that
+            ' offset. Example: cursor 2.5 and Xs 0.4 give 2.1.
             If XOffset < -100 Then
 
                 For iCh As Integer = 0 To MySystemConfig.Channels.Count - 1
                     If MySystemConfig.Channels(iCh).Id = 1 Then
                         XOffset = MySystemConfig.Channels(iCh).Xs
+                        If AcqRadarPull Then XOffset = -XOffset
                     End If
                 Next
             End If

@@ -252,8 +252,8 @@ Public Class LineZero
     ''' example, 4 points become 22. Xs is read but not updated.
     ''' </summary>
     Private Sub RoundedCorners(ByRef Camp As Integer, ByRef X() As Double, ByRef Y() As Double, ByVal Xs() As Single)
-        Dim V1 As Single
-        Dim V2 As Single
+        Dim V1 As Double
+        Dim V2 As Double
         Dim Id As Integer
         Dim Id2 As Integer
 

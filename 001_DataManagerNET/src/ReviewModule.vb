@@ -274,6 +274,7 @@ Module ReviewModule
         Dim J2B1(), J2B2() As Short
         Dim x1, x2 As Integer
         Dim iDepth As Integer
+        Dim iDepth1 As Integer
         Dim XMin1, XMin2 As Single
         Dim XMax1, XMax2 As Single
         Dim Dx1, Dx2 As Single
@@ -292,6 +293,8 @@ Module ReviewModule
         ReDim Depth2(0)
         ReDim J2B1(0)
         ReDim J2B2(0)
+        ' The window's first sample of channel 1, from which CFusion1 and CFusion2 are read.
+        iDepth1 = System.Math.Max(DepthMin / ChannelDepthCell(IdChannel1, DataType) + 1, 1)
         'Acquisisce canale 1
         Call GetBscan(IdChannel1, DataType, XMin1, XMax1, DepthMin, DepthMax, l1, CampDepthc1, Depth1, J2B1)
         'Acquisisce canale 2
@@ -338,7 +341,7 @@ Module ReviewModule
                     ValL1 = ValL1 + 1
                     ValL2 = ValL2 + 1
                     l = l + 1
-                    J2Buffer(l) = CFusion1(iDepth) * J2B1(ValL1) + CFusion2(iDepth) * J2B2(ValL2)
+                    J2Buffer(l) = CFusion1(iDepth1 + iDepth - 1) * J2B1(ValL1) + CFusion2(iDepth1 + iDepth - 1) * J2B2(ValL2)
                 Next iDepth
             Next x1
 

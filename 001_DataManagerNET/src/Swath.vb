@@ -273,13 +273,13 @@ Friend Class Swath
         End If
 
         ' Stops at the first point not earlier than TimeStamp, then steps back to the segment
-        ' start.
+        ' start, which at the first point is the first segment.
         MarkerId = 1
         While TimeStamp > Me.TrajectoryManager.Points(MarkerId).Time _
               And MarkerId < Me.TrajectoryManager.NMarkers
             MarkerId += 1
         End While
-        MarkerId -= 1
+        If MarkerId > 1 Then MarkerId -= 1
         ' E.g. point times 10, 20, 30 and TimeStamp 25 give MarkerId 2 and CoeffDistance
         ' (25-20)/(30-20) = 0.5.
         CoeffDistance = CSng((TimeStamp - Me.TrajectoryManager.Points(MarkerId).Time) / (Me.TrajectoryManager.Points(MarkerId + 1).Time - Me.TrajectoryManager.Points(MarkerId).Time))
