@@ -37,10 +37,10 @@ Public Class DiagnosticTests
     End Sub
 
     ''' <summary>
-    ''' The drawing of the plan view (SystemView) or of the sweep plot (SweepView).
+    ''' The drawing of the plan view (SystemView) or of the sweep plot (SweepView), or of another Part.
     ''' </summary>
-    Private Shared Function Drawing(ByVal D As SystemDiagnostic, ByVal View As String) As Bitmap
-        Dim C As Control = Find(Find(D.FormDiagnostic, View), "PictureView")
+    Private Shared Function Drawing(ByVal D As SystemDiagnostic, ByVal View As String, Optional ByVal Part As String = "PictureView") As Bitmap
+        Dim C As Control = Find(Find(D.FormDiagnostic, View), Part)
         Dim B As New Bitmap(C.Width, C.Height)
         C.DrawToBitmap(B, New Rectangle(0, 0, C.Width, C.Height))
         Return B
@@ -111,6 +111,13 @@ Public Class DiagnosticTests
         Assert.Equal(Green.ToArgb(), Track(B, 0.2).ToArgb())
         ' Antenna 1's frame: its left edge at Ys 0.15, halfway up the window.
         Assert.Equal(Color.Red.ToArgb(), B.GetPixel(CInt(1.35 * B.Width / 3), B.Height \ 2).ToArgb())
+
+        ' Every part OK again: the light turns green and the frame loses its red.
+        D.SetError({False, True}, {0S, 0S, 0S}, New Short(7) {})
+        Light = CType(Find(D.FormDiagnostic, "PictureAntennaConnection"), PictureBox).Image
+        Assert.True(Light.GetPixel(8, 8).G > 150 And Light.GetPixel(8, 8).R < 50)
+        B = Drawing(D, "SystemView")
+        Assert.NotEqual(Color.Red.ToArgb(), B.GetPixel(CInt(1.35 * B.Width / 3), B.Height \ 2).ToArgb())
     End Sub
 
     <Fact>
@@ -124,6 +131,18 @@ Public Class DiagnosticTests
         D.AddSweep(1, 0, 0, 0, J)
         Dim B As Bitmap = Drawing(D, "SweepView")
         Assert.InRange(Row(B, B.Width \ 2, Color.Red), B.Height \ 4 - 1, B.Height \ 4 + 1)
+
+        ' "Show advanced" widens the window to hold the whole sweep view.
+        CType(Find(D.FormDiagnostic, "CommandResize"), Button).PerformClick()
+        Dim Sweep As Control = Find(D.FormDiagnostic, "SweepView")
+        Assert.True(D.FormDiagnostic.ClientRectangle.Contains(Sweep.Bounds))
+        Assert.All(Sweep.Controls.Cast(Of Control), Sub(C) Assert.True(Sweep.ClientRectangle.Contains(C.Bounds), C.Name))
+
+        ' The Depth/Delay button names the axis shown, so its first click changes the axis.
+        Dim Axis As Bitmap = Drawing(D, "SweepView", "PictureGrid")
+        CType(Find(D.FormDiagnostic, "CommandXScale"), Button).PerformClick()
+        Dim Changed As Bitmap = Drawing(D, "SweepView", "PictureGrid")
+        Assert.Contains(Enumerable.Range(0, Axis.Height), Function(Y) Enumerable.Range(0, Axis.Width).Any(Function(X) Axis.GetPixel(X, Y) <> Changed.GetPixel(X, Y)))
 
         ' A double-click opens the axis settings; Y from -20 to 20 puts 5 V at 3/8.
         OnDialog(Sub(F)

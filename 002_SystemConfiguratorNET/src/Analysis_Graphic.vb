@@ -19,7 +19,7 @@ Class Analysis_Graphic_Grid
     Public XClipMin As Single = 0, XClipMax As Single = 100, XClipStep As Single = 10
     Public YClipMin As Single = -10, YClipMax As Single = 10, YClipStep As Single = 2
     Public GridStyle As eClipGridStyle = eClipGridStyle.Dash
-    Public XAxisStyle As XAxis = XAxis.YDELAY
+    Public XAxisStyle As XAxis = XAxis.YDEPTH
     Public Ordinate As String = ""
     Private XMinDefault As Single = 0, XMaxDefault As Single = 100
     Private YMinDefault As Single = -10, YMaxDefault As Single = 10

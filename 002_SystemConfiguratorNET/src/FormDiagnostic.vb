@@ -68,6 +68,7 @@ Public Class FormDiagnostic
 
         Next
         LabelAntennaConnection.Text = "Antenna connection OK"
+        PictureAntennaConnection.Image = My.Resources.led_green
 
         For i = 1 To myAntennaSystem.Antennas.Count
             If AntennaConnection(i) > 0 Then
@@ -78,6 +79,8 @@ Public Class FormDiagnostic
                 SystemView.SetAntennaFaulty(i, True)
                 SystemView.SelectAntenna(i)
                 LabelAntennaConnection.Text = LabelAntennaConnection.Text + "  " + CStr(i)
+            Else
+                SystemView.SetAntennaFaulty(i, False)
             End If
         Next
         LabelRadarSignal.Text = "Radar signal OK"
@@ -198,11 +201,11 @@ Public Class FormDiagnostic
     Private Sub ConfigureClosed()
         ' At this width, the channel details and SweepView, which start near x = 489, fall outside
         ' the form.
-        Me.Width = 490
+        Me.ClientSize = New Size(SystemView.Right + SystemView.Left, ClientSize.Height)
         CommandResize.Text = "Show advanced"
     End Sub
     Private Sub ConfigureExpanded()
-        Me.Width = 988
+        Me.ClientSize = New Size(SweepView.Right + SystemView.Left, ClientSize.Height)
         CommandResize.Text = "Hide advanced"
     End Sub
 

@@ -167,6 +167,7 @@ Partial Class FormGraphSettings
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(311, 353)
+        Me.AutoSize = True
         Me.ControlBox = False
         Me.Controls.Add(Me.GroupDevice)
         Me.Controls.Add(Me.GroupAntenna)

@@ -246,6 +246,7 @@ Partial Class FormSetAnalysisGraphic
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(393, 159)
+        Me.AutoSize = True
         Me.ControlBox = False
         Me.Controls.Add(Me.GroupGrid)
         Me.Controls.Add(Me.CommandCancel)

@@ -209,7 +209,7 @@ Partial Class SweepView
         'SweepView
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Inherit
         Me.Controls.Add(Me.CommandXm)
         Me.Controls.Add(Me.CommandXp)
         Me.Controls.Add(Me.CommandDefault)

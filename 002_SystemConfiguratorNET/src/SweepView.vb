@@ -196,7 +196,7 @@ Class SweepView
 
     End Sub
 
-    Private Sub SweepView_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Resize
+    Private Sub SweepView_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Resize, MyBase.Load
         Static Border As Integer = 50
         PictureLegend.Width = 60
         PictureGrid.Width = Width - CommandVp.Right - PictureLegend.Width
