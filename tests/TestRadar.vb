@@ -88,7 +88,7 @@ Public Module TestRadar
     ''' <summary>
     ''' The sweep that RunAcquisition feeds channel Ch in cycle C (at X = Xs + C * XCell). A pipe
     ''' across the swath at PipeX, PipeDepth deep, gives a hyperbola in every channel; a pipe along
-    ''' the swath at PipeY, PipeYDepth deep, shows in the channels within 0.6 channel spacing of it
+    ''' the swath at PipeY, PipeYDepth deep, shows in the channels within 1.5 channel spacings of it
     ''' from X = PipeYFromX on. NaN: no such pipe.
     ''' </summary>
     Public Function FedSweep(ByVal Config As GPR_System_Configuration, ByVal Ch As GPR_SYSTEM_Channel, ByVal C As Integer, Optional ByVal PipeX As Single = Single.NaN, Optional ByVal PipeY As Single = Single.NaN, Optional ByVal PipeDepth As Single = 0.6) As Int16()
@@ -98,7 +98,7 @@ Public Module TestRadar
             Pipes.Add(New PointF(CSng(DirectSample + R / Ch.YCell), CSng(1.5 * (PipeDepth / R) ^ 2)))
         End If
         Dim A As GPR_SYSTEM_ChannelArray = Config.ChannelsArray.Cast(Of GPR_SYSTEM_ChannelArray).First(Function(CA) CA.Channels.Contains(Ch))
-        If Not Single.IsNaN(PipeY) AndAlso Ch.Xs + C * Ch.XCell >= PipeYFromX AndAlso Math.Abs(Ch.Ys - PipeY) < 0.6 * Math.Abs(A.Channels(A.Channels.Count - 1).Ys - A.Channels(0).Ys) / Math.Max(A.Channels.Count - 1, 1) Then
+        If Not Single.IsNaN(PipeY) AndAlso Ch.Xs + C * Ch.XCell >= PipeYFromX AndAlso Math.Abs(Ch.Ys - PipeY) < 1.5 * Math.Abs(A.Channels(A.Channels.Count - 1).Ys - A.Channels(0).Ys) / Math.Max(A.Channels.Count - 1, 1) Then
             Pipes.Add(New PointF(DirectSample + PipeYDepth / Ch.YCell, 1.5))
         End If
         Return MakeSweep(Ch.NSamples, CSng(1 / (Ch.Freq_MHz * 1000000.0 * Ch.YTimeCell)), DirectSample, Ch.Id * 100000 + C, Pipes.ToArray())

@@ -37,13 +37,13 @@ Public Class DataManager
     Private ChannelsStatus As Int16() '0->Disabled, 1->Enabled
     Private NewDetection As Boolean = True
     ''' <summary>
-    ''' One TrackLPipes and one TrackTPipes per array (1-based, as in ChannelsArray + 1), each on
-    ''' its own copy of the array's detection C-scan, and one TargetUtility for all.
+    ''' One TrackLPipes and one TrackTPipes per array (1-based, as in ChannelsArray + 1), both on
+    ''' one copy of the array's detection C-scan, and one TargetUtility for all.
     ''' </summary>
     Private MyTargetUtility As TargetUtility
     Private TrackL() As AutomaticDetection.TrackLPipes
     Private TrackT() As AutomaticDetection.TrackTPipes
-    Private CScanL(), CScanT() As AutomaticDetection.CScanData
+    Private DetectionCScan() As AutomaticDetection.CScanData
     'Points of the last GetTargets(TCoord1, TCoord2) and the ids of their targets in order
     Private TargetIds As New Collection
     Private TgNpoints As Integer
@@ -1470,8 +1470,9 @@ Public Class DataManager
 
     ''' <summary>
     ''' The trackers of each array step over the columns of its detection C-scan (slice 1 of the
-    ''' stored Swath_NNNN\CScan_0A.CScan, or the live one from marker 1 to the last marker) not yet
-    ''' seen, all of them afresh after NewDetection. Returns the Npoints points in [TCoord1, TCoord2).
+    ''' stored Swath_NNNN\CScan_0A.CScan, made here when missing, or the live one from marker 1 to
+    ''' the last marker) not yet seen, all of them afresh after NewDetection. Returns the Npoints
+    ''' points in [TCoord1, TCoord2).
     ''' </summary>
     Public Function GetTargets(ByVal TCoord1 As Single, ByVal TCoord2 As Single, ByRef Npoints As Integer, ByRef IdTarget() As Integer, ByRef Direction() As String, ByRef IdChannel() As Integer, ByRef TCoord() As Single, ByRef LCoord() As Single, ByRef Depth() As Single, ByRef PropVel() As Single) As Integer
         Dim Arr As GPRConfigurationNET.GPR_SYSTEM_ChannelArray
@@ -1484,15 +1485,15 @@ Public Class DataManager
             NewDetection = False
             MyTargetUtility = New TargetUtility
             AutomaticDetection.DetectionUtility.PropVel = MyVar.StandardPropVel
-            ReDim TrackL(MySystemConfig.ChannelsArray.Count), TrackT(MySystemConfig.ChannelsArray.Count), CScanL(MySystemConfig.ChannelsArray.Count), CScanT(MySystemConfig.ChannelsArray.Count)
+            ReDim TrackL(MySystemConfig.ChannelsArray.Count), TrackT(MySystemConfig.ChannelsArray.Count), DetectionCScan(MySystemConfig.ChannelsArray.Count)
             For I = 1 To MySystemConfig.ChannelsArray.Count
                 TrackL(I) = New AutomaticDetection.TrackLPipes
                 TrackT(I) = New AutomaticDetection.TrackTPipes
-                CScanL(I) = New AutomaticDetection.CScanData
-                CScanT(I) = New AutomaticDetection.CScanData
-                TrackL(I).Init(MyTargetUtility, CScanL(I))
-                TrackT(I).Init(MyTargetUtility, CScanT(I))
+                DetectionCScan(I) = New AutomaticDetection.CScanData
+                TrackL(I).Init(MyTargetUtility, DetectionCScan(I))
+                TrackT(I).Init(MyTargetUtility, DetectionCScan(I))
             Next
+            Call MakeCScanFiles(SelectedSwathIndex)
         End If
 
         NMax = 0
@@ -1519,39 +1520,45 @@ Public Class DataManager
                 StepY = 1
             End If
 
-            For Each D As AutomaticDetection.CScanData In New AutomaticDetection.CScanData() {CScanL(I), CScanT(I)}
-                D.CampY = Arr.Channels.Count
-                ReDim D.YOffset(D.CampY)
-                For K = 1 To D.CampY
-                    D.YOffset(K) = Arr.Channels(K - 1).Ys
-                Next
-                D.YMin = D.YOffset(1)
-                D.YCell = 0.05
-                If D.CampY > 1 Then D.YCell = Math.Abs(D.YOffset(2) - D.YOffset(1))
-                D.XCell = Arr.Channels(0).XCell
-                D.XStart = XStart
+            Dim D As AutomaticDetection.CScanData = DetectionCScan(I)
+            D.CampY = Arr.Channels.Count
+            ReDim D.YOffset(D.CampY)
+            For K = 1 To D.CampY
+                D.YOffset(K) = Arr.Channels(K - 1).Ys
             Next
+            D.YMin = D.YOffset(1)
+            D.YCell = 0.05
+            If D.CampY > 1 Then D.YCell = Math.Abs(D.YOffset(2) - D.YOffset(1))
+            D.XCell = Arr.Channels(0).XCell
+            D.XStart = XStart
 
-            ' TrackLPipes reads column CampX only, so both trackers run once per new column.
-            For C = CScanL(I).CampX + 1 To CampX
+            ' TrackLPipes reads column CampX only, so both trackers run once per new column,
+            ' TrackTPipes first: the cells it claims, which it zeroes, are not taken again as L.
+            For C = D.CampX + 1 To CampX
                 For K = 1 To Arr.Channels.Count
-                    CScanL(I).SetValue(C, K, Value((C - 1) * StepX + (K - 1) * StepY + 1))
-                    CScanT(I).SetValue(C, K, Value((C - 1) * StepX + (K - 1) * StepY + 1))
+                    D.SetValue(C, K, Value((C - 1) * StepX + (K - 1) * StepY + 1))
                 Next
-                CScanL(I).CampX = C
-                CScanT(I).CampX = C
-                TrackL(I).Exe()
+                D.CampX = C
                 TrackT(I).Exe()
+                TrackL(I).Exe()
             Next
             ' Neither tracker lists a C-scan cell twice.
-            NMax = NMax + 2 * CScanL(I).CampX * CScanL(I).CampY
+            NMax = NMax + 2 * D.CampX * D.CampY
         Next
 
         Npoints = 0
         ReDim IdTarget(NMax), Direction(NMax), IdChannel(NMax), TCoord(NMax), LCoord(NMax), Depth(NMax), PropVel(NMax)
         For I = 1 To MySystemConfig.ChannelsArray.Count
+            Arr = MySystemConfig.ChannelsArray(I - 1)
+            K = Npoints + 1
             TrackL(I).GetTargets(TCoord1, TCoord2, Npoints, IdTarget, Direction, IdChannel, TCoord, LCoord, Depth, PropVel)
             TrackT(I).GetTargets(TCoord1, TCoord2, Npoints, IdTarget, Direction, IdChannel, TCoord, LCoord, Depth, PropVel)
+            ' Each point takes the Id of the array's channel whose Ys is nearest its LCoord.
+            For C = K To Npoints
+                For Each Ch As GPRConfigurationNET.GPR_SYSTEM_Channel In Arr.Channels
+                    If IdChannel(C) = 0 OrElse Math.Abs(Ch.Ys - LCoord(C)) < Math.Abs(MySystemConfig.GetChannel(IdChannel(C)).Ys - LCoord(C)) Then IdChannel(C) = Ch.Id
+                Next
+            Next
         Next
         ReDim Preserve IdTarget(Npoints), Direction(Npoints), IdChannel(Npoints), TCoord(Npoints), LCoord(Npoints), Depth(Npoints), PropVel(Npoints)
         Return Npoints

@@ -28,24 +28,27 @@ Class Target
         ComputeLength()
     End Sub
 
-    'Each point takes the mean X of the points on its column in this target and in Targets
+    'Each point takes the mean X and Depth of the points on its column in this target and in Targets
     Sub AverageTarget(ByVal Targets As Collection)
         Dim T As Target
         Dim Q As Point
-        Dim SumX As Single
+        Dim SumX, SumDepth As Single
         Dim N As Integer
         For Each P As Point In Points
             SumX = P.X
+            SumDepth = P.Depth
             N = 1
             For Each T In Targets
                 For Each Q In T.Points
                     If Q.Col = P.Col Then
                         SumX = SumX + Q.X
+                        SumDepth = SumDepth + Q.Depth
                         N = N + 1
                     End If
                 Next
             Next
             P.X = SumX / N
+            P.Depth = SumDepth / N
         Next
         ComputeLength()
     End Sub

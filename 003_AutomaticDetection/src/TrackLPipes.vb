@@ -48,13 +48,12 @@ Class TrackLPipes
                 GoTo Finepassaggio
             End If
             Ipipe = TargetId
-            ' The loop stops on the first non-positive row, or at CampY even when that row is
-            ' still positive.
-            While CScan.GetValue(CScan.CampX, TargetId) > 0 And TargetId < CScan.CampY
+            ' The loop stops on the last positive row of the run.
+            While CScan.GetValue(CScan.CampX, TargetId + 1) > 0 And TargetId < CScan.CampY
                 TargetId = TargetId + 1
             End While
-            ' Rows 10 to 14 end with TargetId 15, so (10+15)/2 = 12.5, which CInt rounds half to
-            ' even, giving 12.
+            ' Rows 10 to 14 give (10+14)/2 = 12; rows 10 to 11 give 10.5, which CInt rounds half
+            ' to even, giving 10.
             Ipipe = CInt((Ipipe + TargetId) / 2)
             ' Row 1 maps to YMin, and each further row adds YCell.
             Y = (Ipipe - 1) * CScan.YCell + CScan.YMin
