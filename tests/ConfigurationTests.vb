@@ -24,10 +24,12 @@ Public Class ConfigurationTests
         Assert.Equal(0.2F, VV.Channels(2).Ys, 4)
         Assert.Equal("RX", Config.GetRX(3, 2).Type)
 
+        Config.GetChannel(4).Enabled = False
         Dim Copy As New GPR_System_Configuration
         Copy.InitFromObj(Config)
         Assert.NotSame(Config.GetChannel(3), Copy.GetChannel(3))
         Assert.Equal(Config.GetChannel(3).Ys, Copy.GetChannel(3).Ys)
+        Assert.False(Copy.GetChannel(4).Enabled)
 
         Config.RemoveAntenna(1)
         Assert.Equal({1, 2, 3}, Config.Channels.Cast(Of GPR_SYSTEM_Channel).Select(Function(C) C.Id).ToArray())

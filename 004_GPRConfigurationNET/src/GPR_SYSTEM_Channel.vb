@@ -84,6 +84,7 @@ Public Class GPR_SYSTEM_Channel
         Me.XCell = Channel.XCell
         Me.Range_ns = Channel.Range_ns
         Me.NSamples = Channel.NSamples
+        Me.Enabled = Channel.Enabled
         Me.MasterInterleaving = Channel.MasterInterleaving
         Me.SlaveInterleaving = Channel.SlaveInterleaving
         Me.Freq_MHz = Channel.Freq_MHz

@@ -251,7 +251,7 @@ Public Class GPR_System_Configuration
 
         S1 = Mid$(S1, Start + 1)
         Start = 1
-        While Start < Len(S1)
+        While Start <= Len(S1)
             X = X + 1
             S1 = Mid$(S1, Start)
             If Len(S1) > 0 Then
