@@ -63,6 +63,19 @@ Public Class AcquisitionTests
     End Sub
 
     <Fact>
+    Public Sub RawSweepAsVolts()
+        ' A sweep's raw samples read back at 32768 counts per 10 V, alone and in a running mean.
+        Dim Sweep As New ACQ_Sweep, Value(4) As Single
+        Sweep.Data_Init(1, 0.0000000001F, 4)
+        Sweep.Data_NewValue(0, 0, 0, 0, 0, 0, {0S, 16384S, -8192S, 4096S, 0S})
+        Sweep.Data_GetArray(1, 0, Value)
+        Assert.Equal({0, 5, -2.5, 1.25, 0}, Value)
+        Sweep.Data_NewValue(0, 0, 0, 0, 0, 0, {0S, 0S, 8192S, 16384S, -16384S})
+        Sweep.Data_GetAverageArray(1, 2, Value)
+        Assert.Equal({0, 2.5, 0, 3.125, -2.5}, Value)
+    End Sub
+
+    <Fact>
     Public Sub PulledAcquisition()
         ' Pulled, the Xs and Ys change sign, so the channels of each array come in descending Ys
         ' and lie 0.25 m behind the wheel, and the wheel counts down while the radar goes forward.

@@ -293,7 +293,7 @@ Friend Class ACQ_BlackBox_Scan
         Return ret
     End Function
 
-    Private Function ACQ_AddSweepWheelDirection(ByVal IdChannel As Integer, ByVal Code As Integer, ByVal ClockCounter As Integer, ByVal TimeStamp As Single, ByVal WheelStepCounter As Integer, ByVal J2Buffer() As Int16) As Integer
+    Private Function ACQ_AddSweepWheelDirection(ByVal IdChannel As Integer, ByVal Code As Integer, ByVal ClockCounter As Integer, ByVal TimeStamp As Double, ByVal WheelStepCounter As Integer, ByVal J2Buffer() As Int16) As Integer
         Static MySwapCounter As Integer
         Dim ret As Integer = 0
         If InvertDirection Then
@@ -309,7 +309,7 @@ Friend Class ACQ_BlackBox_Scan
         Return ret
     End Function
 
-    Private Function AddSweepToProcess(ByVal IdChannel As Integer, ByVal ClockCounter As Integer, ByVal TimeStamp As Single, ByVal Code As Integer, ByVal WheelStepCounterRaw As Integer, ByVal WheelStepCounter As Integer, ByVal J2Buffer() As Int16)
+    Private Function AddSweepToProcess(ByVal IdChannel As Integer, ByVal ClockCounter As Integer, ByVal TimeStamp As Double, ByVal Code As Integer, ByVal WheelStepCounterRaw As Integer, ByVal WheelStepCounter As Integer, ByVal J2Buffer() As Int16)
         Dim i As Integer
         Dim j As Integer
         Static Prev_WheelStepCounter As Long = 0
@@ -318,7 +318,8 @@ Friend Class ACQ_BlackBox_Scan
         Dim CursorXForStore As Single
 
         'se è il primo canale inizializza libreria in processo
-        Dim ret As Object = 0
+        ' The sweep has arrived, so its channel reads 2 (data present) in ChannelStatus.
+        Dim ret As Object = 2
 
         If IdChannel = FirstChannel Then
             ' Direction is decided only on the first channel, and the other channels of the cycle
@@ -379,7 +380,7 @@ Friend Class ACQ_BlackBox_Scan
                         ' order, mapped back to channel Ids.
                         For j = 0 To MySystemConfig.Channels.Count - 1
                             ConvRealToInt2(CampYProcessed, MyJ2Buffer(1), ProcessedBuffer(i))
-                            MySwath.StoreSweep(2, FromIdToIdChannel(j + 1), Code, MyClockCounter(IdSweepProcessed), MyWheelCounter(IdSweepProcessed), CursorXForStore, MyJ2Buffer)
+                            MySwath.StoreSweep(2, FromIdToIdChannel(j + 1), Code, MyClockCounter(IdSweepProcessed Mod MaxBuffer), MyWheelCounter(IdSweepProcessed Mod MaxBuffer), CursorXForStore, MyJ2Buffer)
                             i = i + CampYProcessed
                         Next
 
@@ -391,7 +392,7 @@ Friend Class ACQ_BlackBox_Scan
                         ' previous loop ended.
                         For j = 0 To MySystemConfig.Channels.Count - 1
                             ConvRealToInt2(CampYProcessed, MyJ2Buffer(1), ProcessedBuffer(i))
-                            MySwath.StoreSweep(3, FromIdToIdChannel(j + 1), Code, MyClockCounter(IdSweepProcessed), MyWheelCounter(IdSweepProcessed), CursorXForStore, MyJ2Buffer)
+                            MySwath.StoreSweep(3, FromIdToIdChannel(j + 1), Code, MyClockCounter(IdSweepProcessed Mod MaxBuffer), MyWheelCounter(IdSweepProcessed Mod MaxBuffer), CursorXForStore, MyJ2Buffer)
                             i = i + CampYProcessed
                         Next
 
@@ -404,7 +405,7 @@ Friend Class ACQ_BlackBox_Scan
                             ' 1, with all other samples zero. A value of 1.0 gives 3276. Beyond
                             ' about ±10 the CShort conversion throws OverflowException.
                             MyJ2Buffer(1) = CShort(ProcessedBuffer(i) * 3276)
-                            MySwath.StoreSweep(4, FromIdToIdChannel(j + 1), Code, MyClockCounter(IdSweepProcessed), MyWheelCounter(IdSweepProcessed), CursorXForStore, MyJ2Buffer)
+                            MySwath.StoreSweep(4, FromIdToIdChannel(j + 1), Code, MyClockCounter(IdSweepProcessed Mod MaxBuffer), MyWheelCounter(IdSweepProcessed Mod MaxBuffer), CursorXForStore, MyJ2Buffer)
                             i = i + CampYDetected
                         Next
                     End If

@@ -289,7 +289,7 @@ Class ACQ_Sweep
     Public Sub Data_GetArray(ByVal DataType As Integer, ByVal IndexOffset As Integer, ByRef ArrayValue() As Single)
         Select Case DataType
             Case 1
-                CopyArray(Camp, 1, RawData(1), ArrayValue(1 + IndexOffset))
+                ConvInt2ToReal(Camp, RawData(1), ArrayValue(1 + IndexOffset))
             Case 2
                 CopyArray(Camp, 1, StndProcessedData(1), ArrayValue(1 + IndexOffset))
             Case 3
@@ -299,7 +299,7 @@ Class ACQ_Sweep
     Public Sub Data_GetArray(ByVal DataType As Integer, ByVal IndexOffset As Integer, ByVal MaxCamp As Integer, ByRef ArrayValue() As Single)
         Select Case DataType
             Case 1
-                CopyArray(MaxCamp, 1, RawData(1), ArrayValue(1 + IndexOffset))
+                ConvInt2ToReal(MaxCamp, RawData(1), ArrayValue(1 + IndexOffset))
             Case 2
                 CopyArray(MaxCamp, 1, StndProcessedData(1), ArrayValue(1 + IndexOffset))
             Case 3
@@ -312,7 +312,9 @@ Class ACQ_Sweep
         Else
             Select Case DataType
                 Case 1
-                    MeanArray(nStep, Camp, RawData(1), ArrayValue(1))
+                    Dim RawValue(Camp) As Single
+                    ConvInt2ToReal(Camp, RawData(1), RawValue(1))
+                    MeanArray(nStep, Camp, RawValue(1), ArrayValue(1))
                 Case 2
                     MeanArray(nStep, Camp, StndProcessedData(1), ArrayValue(1))
                 Case 3
