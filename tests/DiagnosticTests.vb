@@ -61,16 +61,17 @@ Public Class DiagnosticTests
     End Function
 
     ''' <summary>
-    ''' Runs Action on the modal dialog that the next step opens.
+    ''' Runs Action on the modal dialog that the next step opens; stopping the timer returned drops it.
     ''' </summary>
-    Private Shared Sub OnDialog(ByVal Action As Action(Of Form))
+    Private Shared Function OnDialog(ByVal Action As Action(Of Form)) As Timer
         Dim T As New Timer With {.Interval = 50}
         AddHandler T.Tick, Sub()
-                               Dim F As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(O) O.Modal)
+                               Dim F As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(O) O.Modal)
                                If F IsNot Nothing Then T.Stop() : Action(F)
                            End Sub
         T.Start()
-    End Sub
+        Return T
+    End Function
 
     <Fact>
     Public Sub DiagnosticWindowShowsPlanViewAndChannelDetails()
@@ -84,6 +85,8 @@ Public Class DiagnosticTests
         Dim B As Bitmap = Drawing(D, "SystemView")
         Assert.Equal(Green.ToArgb(), Track(B, 0.3).ToArgb())
         Assert.Equal(Green.ToArgb(), Track(B, -0.4).ToArgb())
+        ' The encoder, 0.2 m by 0.3 m at the origin, is outlined in light grey.
+        Assert.Contains(Color.LightGray.ToArgb(), Enumerable.Range(0, B.Width).Select(Function(X) B.GetPixel(X, B.Height * 9 \ 20).ToArgb()))
 
         ' A double-click opens the graph settings; channels "Not visible" hides the tracks.
         OnDialog(Sub(F)
@@ -153,6 +156,19 @@ Public Class DiagnosticTests
         Raise(Find(Find(D.FormDiagnostic, "SweepView"), "PictureView"), "MouseDoubleClick", 100, 100)
         B = Drawing(D, "SweepView")
         Assert.InRange(Row(B, B.Width \ 2, Color.Red), B.Height * 3 \ 8 - 1, B.Height * 3 \ 8 + 1)
+        ' The dialog's numbers take a decimal point: "30,5" is refused, not stored as 30.
+        OnDialog(Sub(F)
+                     Find(F, "TextYMax").Text = "30,5"
+                     Dim Message As Timer = OnDialog(Sub(M)
+                                                         M.Close()
+                                                         CType(Find(F, "CommandCancel"), Button).PerformClick()
+                                                     End Sub)
+                     CType(Find(F, "CommandApply"), Button).PerformClick()
+                     Message.Stop()
+                 End Sub)
+        Raise(Find(Find(D.FormDiagnostic, "SweepView"), "PictureView"), "MouseDoubleClick", 100, 100)
+        B = Drawing(D, "SweepView")
+        Assert.InRange(Row(B, B.Width \ 2, Color.Red), B.Height * 3 \ 8 - 1, B.Height * 3 \ 8 + 1)
 
         ' Power of a faulty (unfiltered) channel: the mean of 25 and 0 V^2 is 11 dB on -80..20 dB.
         D.SetError({False, True}, {0S, 0S, 0S}, {0S, 1S, 0S, 0S, 0S, 0S, 0S, 0S})
@@ -162,6 +178,33 @@ Public Class DiagnosticTests
         B = Drawing(D, "SweepView")
         Dim Expected As Integer = CInt((20 - 10 * Math.Log10(12.5)) / 100 * B.Height)
         Assert.InRange(Row(B, B.Width \ 2, Color.Red), Expected - 1, Expected + 1)
+    End Sub
+
+    <Fact>
+    Public Sub StoreKeepsReferenceCurves()
+        Dim D As SystemDiagnostic = NewDiagnostic()
+        ' Store before any sweep keeps nothing; past nine curves the colours come round again.
+        Dim Store As Button = CType(Find(D.FormDiagnostic, "CommandStore"), Button)
+        Store.PerformClick()
+        For i = 1 To 10
+            D.AddSweep(1, 0, 0, 0, New Short(256) {})
+            Store.PerformClick()
+        Next
+        D.AddSweep(1, 0, 0, 0, New Short(256) {})
+        Dim B As Bitmap = Drawing(D, "SweepView")
+        Assert.InRange(Row(B, B.Width \ 2, Color.Blue), B.Height \ 2 - 1, B.Height \ 2 + 1)
+    End Sub
+
+    <Fact>
+    Public Sub SetValueReturnsTheEditedText()
+        Dim T As Type = GetType(SystemDiagnostic).Assembly.GetType("SystemConfiguratorNET.FormSetValue")
+        Dim Args() As Object = {"1"}
+        OnDialog(Sub(F)
+                     Find(F, "TextValue").Text = "2"
+                     CType(Find(F, "CommandApply"), Button).PerformClick()
+                 End Sub)
+        Assert.True(T.GetMethod("View").Invoke(Activator.CreateInstance(T), Args))
+        Assert.Equal("2", Args(0))
     End Sub
 
     <Fact>

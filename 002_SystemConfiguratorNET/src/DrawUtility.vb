@@ -17,6 +17,8 @@ Module DrawUtility
 
         FillRoundedRectangle(objGraphics, rectBrush, X1, Y1, Width, Height, Diameter)
         DrawRoundedRectangle(objGraphics, rectPen, X1, Y1, Width, Height, Diameter)
+        rectPen.Dispose()
+        rectBrush.Dispose()
     End Sub
 
     ''' <summary>

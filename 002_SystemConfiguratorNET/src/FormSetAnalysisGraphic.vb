@@ -49,8 +49,8 @@ Friend Class FormSetAnalysisGraphic
     End Function
 
     Private Function ValidData() As Boolean
-        ' Each check converts text to Single; a failed conversion jumps to err, which shows the
-        ' msg set last.
+        ' Each check converts text to Single as Val reads it, with a decimal point and no thousands
+        ' separator; a failed conversion jumps to err, which shows the msg set last.
         On Error GoTo err
         Dim k As Integer, msg As String
         Dim number As Single
@@ -59,15 +59,15 @@ Friend Class FormSetAnalysisGraphic
         ' message is shown.
         TextXmin.Focus()
         msg = "Invalid X-Min "
-        number = TextXmin.Text
+        number = Single.Parse(TextXmin.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
 
         TextXMax.Focus()
         msg = "Invalid X-Max "
-        number = TextXMax.Text
+        number = Single.Parse(TextXMax.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
 
         TextXStep.Focus()
         msg = "Invalid X-Step "
-        number = TextXStep.Text
+        number = Single.Parse(TextXStep.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         number = Val(TextXStep.Text)
         If (number <= 0) Then
             msg = "X-Step must be positive "
@@ -85,15 +85,15 @@ Friend Class FormSetAnalysisGraphic
 
         TextYMin.Focus()
         msg = "Invalid Y-Min "
-        number = TextYMin.Text
+        number = Single.Parse(TextYMin.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
 
         TextYMax.Focus()
         msg = "Invalid Y-Max "
-        number = TextYMax.Text
+        number = Single.Parse(TextYMax.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
 
         TextYStep.Focus()
         msg = "Invalid Y-Step "
-        number = TextYStep.Text
+        number = Single.Parse(TextYStep.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         number = Val(TextYStep.Text)
         If (number <= 0) Then
             msg = "Y-Step must be positive "

@@ -1,6 +1,6 @@
 Friend Class FormSetValue
     Private Ok As Boolean
-    Public Function View(ByVal Text As String) As Boolean
+    Public Function View(ByRef Text As String) As Boolean
         Dim Restult As Boolean = False
         TextValue.Text = Text
         ' Apply sets Ok and Cancel clears it before hiding the form, which returns from

@@ -150,9 +150,8 @@ Class SweepView
 
         NewData = New Analysis_Graphic_Data
 
-        ' Colours are picked by Count+1 from nine entries, so at most eight stored curves leave a
-        ' colour for the live one.
-        NewData.Init("Ch." & CStr(ChannelId), MyColors(DataCollection.Count + 1), Camp, X, V)
+        ' Colours are picked by Count+1 from nine entries, taken in turn again past the ninth.
+        NewData.Init("Ch." & CStr(ChannelId), MyColors(DataCollection.Count Mod MyColors.Count + 1), Camp, X, V)
         Draw()
 
     End Sub
@@ -403,8 +402,8 @@ Class SweepView
 
     Private Sub CommandStore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CommandStore.Click
         ' View creates a new object for each sweep, so the stored curve is not overwritten.
-        ' Resetting CountPw starts a fresh average.
-        DataCollection.Add(NewData)
+        ' Resetting CountPw starts a fresh average. Before the first sweep there is nothing to store.
+        If NewData IsNot Nothing Then DataCollection.Add(NewData)
         CountPw = 0
         Draw()
     End Sub

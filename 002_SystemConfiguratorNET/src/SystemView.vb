@@ -42,7 +42,7 @@ Friend Class SystemView
     End Sub
     Public Sub DefineStructure(ByVal AntennaSystem As AntennaSystem)
 
-        Dim ApplicationDirectory As String = ""
+        Dim ApplicationDirectory As String = ApplicationPath
         ' The lists are cleared first so that a new system replaces the old drawing instead of
         ' adding to it.
         MyAntennaModules.Clear()
@@ -262,6 +262,9 @@ Friend Class SystemView
                 MyChannelModules(i).Draw(e, ChannelDrawingStyle, Me.Width, Me.Height, XClipMin, XClipMax, YClipMin, YClipMax)
             End If
         Next
+        For i = 1 To MyDeviceModules.Count
+            MyDeviceModules(i).Draw(e, DeviceDrawingStyle, Me.Width, Me.Height, XClipMin, XClipMax, YClipMin, YClipMax)
+        Next
         If DrawAxisStyle = 1 Then
             ' The origin lies at pixel -XClipMin*Width/range across and YClipMax*Height/range
             ' down, the inverse of the mouse mapping.
@@ -333,6 +336,10 @@ Friend Class SystemView
                     e.Graphics.DrawString(Translate("TX/RX selection – RMB"), sFace, sBrush, 5, 18)
             End Select
         End If
+        p.Dispose()
+        sFace.Dispose()
+        sBrush.Dispose()
+        sFormat.Dispose()
     End Sub
     Private Sub PictureZoomIn_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureZoomIn.MouseUp
         ' The zoom-in button passes a negative Delta, which shrinks the visible range.

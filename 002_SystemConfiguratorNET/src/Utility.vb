@@ -83,7 +83,7 @@ Ereg:
     Public Function LimitedTextD(ByRef Ndecimal As Short, ByRef V As Double) As String
     
         Dim I As Integer
-        Dim LimV As Single
+        Dim LimV As Double
 
         LimV = V
         
