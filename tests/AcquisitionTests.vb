@@ -132,4 +132,22 @@ Public Class AcquisitionTests
         Directory.Delete(Path.GetDirectoryName(Zone), True)
     End Sub
 
+    <Fact>
+    Public Sub ArrayGoesOnAfterResetData()
+        ' An array cleared by ResetData sizes its buffers again for the sweeps that follow.
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration()
+        Dim Zone As String = Nothing
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        RunAcquisition(DM, Config, 40, KeepOpen:=True)
+        Dim Sw As Swath = GetType(DataManager).GetField("Swath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(DM)
+        Sw.AcqScan.AntennasArrays(1).ResetData()
+        For C As Integer = 40 To 60
+            For Each Ch As GPR_SYSTEM_Channel In Config.Channels
+                DM.AddSweep(Ch.Id, 0, Clock0 + C * 1000, 30000 + C, FedSweep(Config, Ch, C))
+            Next
+        Next
+        DM.EndACQ()
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
 End Class

@@ -29,6 +29,43 @@ Public Class ProcessSettingsTests
         Assert.Equal(100000000.0F, ACQ_StoreModule.ProcessSettingCollection(1).FirYFreqMin)
     End Sub
 
+    <Fact>
+    Public Sub ApplyReadsADecimalComma()
+        ' Under a decimal-comma culture a depth typed as 1,5 is saved as 1.5.
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Empty(Operate(NewDataManager(),
+                Sub(D)
+                    Page(D, 0).TextMaxDepth.Text = "1,5"
+                    D.CommandApply.PerformClick()
+                End Sub))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+        Assert.Equal(1.5F, ACQ_StoreModule.ProcessSettingCollection(1).MaxDepth)
+    End Sub
+
+    <Fact>
+    Public Sub CopyTakesTheThresholdCamp()
+        Dim Copy As New ProcessSettings
+        Copy.InitFromThisSettings(New ProcessSettings With {.ExtimateThresholdCamp = 5})
+        Assert.Equal(5, Copy.ExtimateThresholdCamp)
+    End Sub
+
+    <Fact>
+    Public Sub FirCommandFiltersInItsBand()
+        ' A 600 MHz pulse of 3 V, band-passed at 100 to 200 MHz, keeps well under 1 V.
+        Dim Ch As New ACQ_Channel With {.CampY = 256, .Range_ns = 40}
+        Ch.Init("", Nothing)
+        Ch.InitMemory(1)
+        Ch.SetTrajectoryManager(New TrajectoryManager)
+        Ch.CampX = 1
+        Ch.AddSweep(0, 0, 0, 0, 0, MakeSweep(256, 10.7, DirectSample, 1))
+        Ch.ProcessLine("FILTER_FIR_Y 100000000,200000000")
+        Assert.InRange(Ch.MySweeps(1).StndProcessedData.Max(Function(V) Math.Abs(V)), 0, 1)
+    End Sub
+
     ''' <summary>
     ''' Settings 1 are the HH 600 MHz array's, 2 the VV 200 MHz array's.
     ''' </summary>

@@ -32,6 +32,8 @@ Friend Class ACQ_ChArray
     Dim MyLastIdChannel As Integer = 0
     Dim MyScan As ACQ_Scan
     Dim ReViewPhase As Boolean = False
+    Dim FirstVV As Boolean = False
+    Dim ViewPhaseCode As Integer = 0
     ''' <summary>
     ''' Buffers reach the kernel by passing element (1) by reference, so it works from index 1
     ''' onward; slot 0 is never passed.
@@ -70,7 +72,7 @@ Friend Class ACQ_ChArray
 
     ''' <summary>
     ''' Static locals in the processing and detection methods keep their values; Mat, YOffset and
-    ''' MySweeps are sized again only by the one-time setup in Process3D_RealTime.
+    ''' MySweeps are sized again by the setup in Process3D_RealTime, which runs again after this.
     ''' </summary>
     Sub ResetData()
         ReDim Value(0)
@@ -80,6 +82,8 @@ Friend Class ACQ_ChArray
         ReDim Mat(0)
         ReDim YOffset(0)
         ReDim MySweeps(0)
+        FirstVV = False
+        ViewPhaseCode = 0
         NTimeStamp = 0
     End Sub
 
@@ -214,12 +218,10 @@ Friend Class ACQ_ChArray
     End Sub
 
     Sub Process3D_RealTime()
-        Static ViewPhaseCode As Integer = 0
         Static IdChMinX As Integer = 1
         Static IdChMaxX As Integer = 1
         Static CampStepBack As Integer = 0
         Static MinX As Single = 1000
-        Static FirstVV As Boolean = False
         Dim i As Integer
         Dim j As Integer
         Dim AllValid As Boolean
@@ -235,8 +237,8 @@ Friend Class ACQ_ChArray
             AllValid = AllValid And BScans(i).CampX > 0
         Next
         If AllValid Then
-            ' Runs once per object, after every channel holds a sweep; MinX and MaxX start at 1000
-            ' and -1000, so offsets must lie inside that range.
+            ' Runs once per object and again after ResetData, after every channel holds a sweep;
+            ' MinX and MaxX start at 1000 and -1000, so offsets must lie inside that range.
             If FirstVV = False Then
                 ReDim Mat(CampY * NBscans)
                 ReDim YOffset(NBscans)
@@ -626,7 +628,7 @@ Friend Class ACQ_ChArray
                 For X = XToCheck To CurrentXToCheck Step BScans(1).XCell
                     For i = 1 To NBscans
                         LastX = LastX + 1
-                        BScans(i).GetMySweepAtX(CurrentX, MySweep)
+                        BScans(i).GetMySweepAtX(X, MySweep)
 
                         MaxForLayers(MyVar.NumLayersForDetection(BScans(1).IdChannel), CampForLayer, MySweep.MigratedData(1), MySweep.MaxForLayer(1))
                         For NumCampionatura = 1 To MyVar.NumLayersForDetection(BScans(1).IdChannel)

@@ -527,7 +527,10 @@ Friend Class ACQ_Channel
         ' Commands match case-insensitively on their prefix. In these branches, sweep numbers
         ' index MySweeps directly, so CampX must not exceed StoredSWeeps.
         If UCase(Mid(Command, 1, 12)) = "FILTER_FIR_Y" Then
+            ' The range follows the command in Hz, e.g. "FILTER_FIR_Y 100000000,1500000000".
             Dim FreqMin, FreqMax As Single
+            Dim Range() As String = Split(Mid(Command, 13), ",")
+            FreqMin = Val(Range(0)) : FreqMax = Val(Range(1))
             For IdSweep = 1 To CampX
                 MySweeps(IdSweep).Process_Init(MyVar.DataType_ProcessedData)
                 MySweeps(IdSweep).Process_FIR(FreqMin, FreqMax, True)
@@ -643,12 +646,14 @@ Friend Class ACQ_Channel
             Dim IdSample2 As Integer = CInt(Math.Min(ProcessSettings.MaxDepth / YCell + 1, CampY))
             ' During acquisition LastSweep equals IdSWeep, so only earlier sweeps are added. Those
             ' sweeps have already been fully processed.
-            For IdSweep = StartSweep To LastSweep - 1
-                CampSWeep += 1
-                Call GetMySweeps(IdSweep, Sweep)
-                Dim DeltaX As Single = X1 - Sweep.X
-                Call MigrationTDStep(CampY, IdSample1, IdSample2, DeltaX, Sweep.StndProcessedData(1), MigrSweep(1))
-            Next IdSweep
+            For IdNear As Integer = StartSweep To LastSweep
+                If IdNear <> IdSWeep Then
+                    CampSWeep += 1
+                    Call GetMySweeps(IdNear, Sweep)
+                    Dim DeltaX As Single = X1 - Sweep.X
+                    Call MigrationTDStep(CampY, IdSample1, IdSample2, DeltaX, Sweep.StndProcessedData(1), MigrSweep(1))
+                End If
+            Next IdNear
             ' Normalises for the number of sweeps summed. With 25 neighbours plus the sweep
             ' itself, the factor is 1/sqrt(26), about 0.196.
             Dim ScaleFactor As Single = 1 / Math.Sqrt(Math.Max(CampSWeep, 1))
@@ -861,6 +866,9 @@ Friend Class ACQ_Channel
                             TimeTohs1 = True
                         End If
                     Next
+                    If DetectionToLeft And DetectionToRight Or TimeTohs And TimeTohs1 Then
+                        Camp2 = 0
+                    End If
                 End If
 
                 ' Identical time stamps across the loop mean the clock has stopped.
@@ -1154,7 +1162,7 @@ Friend Class ACQ_Channel
             ' The sweeps in the window then go through the same stages, in the same order, as
             ' ACQ_Process_OneVision.
             If ProcessSettings.EnabledSTC1 Then
-                ComputeSTCSmooth(CampX - CampCalibration + 1, CampX, STC)
+                ComputeSTCSmooth(FirstSweep, CampX, STC)
             End If
 
             EnabledProcessing = True

@@ -79,25 +79,25 @@ Friend Class ACQ_ProcessSettingPage
                 Return False
             End If
             ' Both limits are inclusive, 10 to 5000 MHz.
-            If Val(TextFreqMin.Text) < 10 Or Val(TextFreqMin.Text) > 5000 Then
+            If Val(Replace(TextFreqMin.Text, ",", ".")) < 10 Or Val(Replace(TextFreqMin.Text, ",", ".")) > 5000 Then
                 ApplySettings = False
                 X = MsgBox(ArrayName + ": Low Cut must be a number between " & LimitedText(2, 10) & " and " & LimitedText(2, 5000) & " MHz", MsgBoxStyle.Exclamation)
                 Exit Function
             End If
-            If Val(TextFreqMax.Text) < 10 Or Val(TextFreqMax.Text) > 5000 Then
+            If Val(Replace(TextFreqMax.Text, ",", ".")) < 10 Or Val(Replace(TextFreqMax.Text, ",", ".")) > 5000 Then
                 ApplySettings = False
                 X = MsgBox(ArrayName + ": High Cut must be a number between " & LimitedText(2, 10) & " and " & LimitedText(2, 5000) & " MHz", MsgBoxStyle.Exclamation)
                 Exit Function
             End If
 
             ' Strictly less, so equal low and high cuts are rejected.
-            If Val(TextFreqMin.Text) < Val(TextFreqMax.Text) Then
+            If Val(Replace(TextFreqMin.Text, ",", ".")) < Val(Replace(TextFreqMax.Text, ",", ".")) Then
                 If TextFreqMin.Enabled Then
                     ' Back to Hz, e.g. 250 MHz becomes 2.5E+8.
-                    ProcessSettings.FirYFreqMin = Val(TextFreqMin.Text) * 1.0E+6
+                    ProcessSettings.FirYFreqMin = Val(Replace(TextFreqMin.Text, ",", ".")) * 1.0E+6
                 End If
                 If TextFreqMax.Enabled Then
-                    ProcessSettings.FirYFreqMax = Val(TextFreqMax.Text) * 1.0E+6
+                    ProcessSettings.FirYFreqMax = Val(Replace(TextFreqMax.Text, ",", ".")) * 1.0E+6
                 End If
 
             Else
@@ -114,12 +114,12 @@ Friend Class ACQ_ProcessSettingPage
                 Exit Function
             End If
             ' Zero is accepted and 10 m is the inclusive upper limit.
-            If Val(TextMaxDepth.Text) < 0 Or Val(TextMaxDepth.Text) > 10 Then
+            If Val(Replace(TextMaxDepth.Text, ",", ".")) < 0 Or Val(Replace(TextMaxDepth.Text, ",", ".")) > 10 Then
                 ApplySettings = False
                 X = MsgBox(ArrayName + ": depth.max must be a positive number smaller than " & LimitedText(2, 10), vbExclamation)
                 Exit Function
             End If
-            ProcessSettings.MaxDepth = Val(TextMaxDepth.Text)
+            ProcessSettings.MaxDepth = Val(Replace(TextMaxDepth.Text, ",", "."))
 
         End If
 
@@ -131,12 +131,12 @@ Friend Class ACQ_ProcessSettingPage
                 ApplySettings = False
                 Exit Function
             End If
-            If Val(TextMaxDepthT.Text) < 0 Or Val(TextMaxDepthT.Text) > 10 Then
+            If Val(Replace(TextMaxDepthT.Text, ",", ".")) < 0 Or Val(Replace(TextMaxDepthT.Text, ",", ".")) > 10 Then
                 ApplySettings = False
                 X = MsgBox(ArrayName + ": depth.max must be a positive number smaller than " & LimitedText(2, 10), vbExclamation)
                 Exit Function
             End If
-            ProcessSettings.MaxDepth = Val(TextMaxDepthT.Text)
+            ProcessSettings.MaxDepth = Val(Replace(TextMaxDepthT.Text, ",", "."))
 
         End If
 
@@ -147,13 +147,13 @@ Friend Class ACQ_ProcessSettingPage
                 Exit Function
             End If
             ' Only negative values are rejected. Zero passes and there is no upper limit.
-            If Val(TextClearXwindow.Text) < 0 Then
+            If Val(Replace(TextClearXwindow.Text, ",", ".")) < 0 Then
                 ApplySettings = False
                 X = MsgBox(ArrayName + ": " & LabelTitle_6.Text & ",window width must be a positive number!", vbExclamation)
                 Exit Function
             End If
             If TextClearXwindow.Enabled Then
-                ProcessSettings.Wnd_ClearX = Val(TextClearXwindow.Text)
+                ProcessSettings.Wnd_ClearX = Val(Replace(TextClearXwindow.Text, ",", "."))
             End If
         End If
 
@@ -164,11 +164,11 @@ Friend Class ACQ_ProcessSettingPage
 
             If Not ValidText(TextThreshold.Text, LabelTitle_11.Text & " " & Label_Synth_3.Text) Then
                 ApplySettings = False
-            ElseIf Val(TextThreshold.Text) < 1 Or Val(TextThreshold.Text) > 30 Then
+            ElseIf Val(Replace(TextThreshold.Text, ",", ".")) < 1 Or Val(Replace(TextThreshold.Text, ",", ".")) > 30 Then
                 ApplySettings = False
                 X = MsgBox(ArrayName + ": Threshold must be a number between " & LimitedText(2, 1) & " and " & LimitedText(2, 30) & " dB", MsgBoxStyle.Exclamation)
             Else
-                ProcessSettings.DetectionThreshold_dB = Val(TextThreshold.Text)
+                ProcessSettings.DetectionThreshold_dB = Val(Replace(TextThreshold.Text, ",", "."))
 
             End If
         End If

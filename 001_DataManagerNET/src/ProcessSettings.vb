@@ -98,35 +98,38 @@ Friend Class ProcessSettings
             Dim f1 As Integer, f2 As Integer
             Dim x1 As Integer
             Dim x2 As Single
-            Do While Not EOF(iFile)
-                StrLine = LineInput(iFile)
-                strUCase = UCase(StrLine)
-                If strUCase = "<CALIBRATION_SWEEPS>" Then
-                    Input(iFile, CalibrationCamp)
-                ElseIf strUCase = "<DETECTION_THRESHOLD_DB>" Then
-                    Input(iFile, PolarizationString)
-                    Input(iFile, x2)
-                    If PolarizationString = Polarization Then DetectionThreshold_dB = x2
-                ElseIf strUCase = "<EXTIMATE_THRESHOLD_CAMP>" Then
-                    ' Applied only when the polarization from the most recent
-                    ' <DETECTION_THRESHOLD_DB> entry matches, so the order of tags matters.
-                    Input(iFile, x2)
-                    If PolarizationString = Polarization Then ExtimateThresholdCamp = CInt(x2)
-                ElseIf strUCase = "<FIR_FTX_FLOW_FHIGH_MHZ>" Then
-                    Input(iFile, x1)
-                    Input(iFile, f1)
-                    Input(iFile, f2)
-                    ' An entry applies when its frequency is within 50 MHz of Freq_MHz, so 400
-                    ' matches entries from 351 to 449. Limits are given in MHz and stored in Hz,
-                    ' and a later matching entry wins.
-                    If Math.Abs(x1 - Freq_MHz) < 50 Then
-                        FirYFreqMin = CSng(f1 * 1000000.0) : FirYFreqMax = CSng(f2 * 1000000.0)
+            Try
+                Do While Not EOF(iFile)
+                    StrLine = LineInput(iFile)
+                    strUCase = UCase(StrLine)
+                    If strUCase = "<CALIBRATION_SWEEPS>" Then
+                        Input(iFile, CalibrationCamp)
+                    ElseIf strUCase = "<DETECTION_THRESHOLD_DB>" Then
+                        Input(iFile, PolarizationString)
+                        Input(iFile, x2)
+                        If PolarizationString = Polarization Then DetectionThreshold_dB = x2
+                    ElseIf strUCase = "<EXTIMATE_THRESHOLD_CAMP>" Then
+                        ' Applied only when the polarization from the most recent
+                        ' <DETECTION_THRESHOLD_DB> entry matches, so the order of tags matters.
+                        Input(iFile, x2)
+                        If PolarizationString = Polarization Then ExtimateThresholdCamp = CInt(x2)
+                    ElseIf strUCase = "<FIR_FTX_FLOW_FHIGH_MHZ>" Then
+                        Input(iFile, x1)
+                        Input(iFile, f1)
+                        Input(iFile, f2)
+                        ' An entry applies when its frequency is within 50 MHz of Freq_MHz, so 400
+                        ' matches entries from 351 to 449. Limits are given in MHz and stored in Hz,
+                        ' and a later matching entry wins.
+                        If Math.Abs(x1 - Freq_MHz) < 50 Then
+                            FirYFreqMin = CSng(f1 * 1000000.0) : FirYFreqMax = CSng(f2 * 1000000.0)
+                        End If
+                    ElseIf strUCase = "<MAX_DEPTH>" Then
+                        Input(iFile, MaxDepth)
                     End If
-                ElseIf strUCase = "<MAX_DEPTH>" Then
-                    Input(iFile, MaxDepth)
-                End If
-            Loop
-            FileClose(iFile)
+                Loop
+            Finally
+                FileClose(iFile)
+            End Try
         End If
 
     End Sub
@@ -143,6 +146,7 @@ Friend Class ProcessSettings
         Wnd_Migr = ProcessSettings.Wnd_Migr
         Wnd_ClearX = ProcessSettings.Wnd_ClearX
         MaxDepth = ProcessSettings.MaxDepth
+        ExtimateThresholdCamp = ProcessSettings.ExtimateThresholdCamp
         EnabledCalibration = ProcessSettings.EnabledCalibration
         EnabledWriteProcessedData = ProcessSettings.EnabledWriteProcessedData
         EnabledWriteRawData = ProcessSettings.EnabledWriteRawData
