@@ -182,4 +182,60 @@ Public Class ReviewTests
         Directory.Delete(Path.GetDirectoryName(Zone), True)
     End Sub
 
+    <Fact>
+    Public Sub ScanFileWriterAndReader()
+        ' Channels 2 (4 samples) and 3 (2000 samples, sample k = k): 100 sweeps of 3 with 3 of 2
+        ' among them fill the first file, 2 more of 3 the second, 1 the text-header third. Each
+        ' file ends with its last record and its header gives its own sweep ids; GetData reads a
+        ' record from its start and GetBScan of channel 2 steps over channel 3's records.
+        Dim Zone As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(Zone)
+        Dim Out As New DXI_Out
+        Out.Init(Zone, 2, {0, 2, 3}, {0, 4, 2000}, 2, "Test", 1, 1, New Collection)
+        Dim S3 = Enumerable.Range(0, 2001).Select(Function(K) CShort(K)).ToArray()
+        For S As Integer = 1 To 103
+            Out.AddSweep(False, 3, S, S, S, S3)
+            If S <= 3 Then Out.AddSweep(False, 2, S, S, S, New Short() {0, -10 * S - 1, -10 * S - 2, -10 * S - 3, -10 * S - 4})
+            If S = 100 Or S = 102 Then Out.WriteFileScan()
+        Next
+        Out.WriteFileScan2()
+        Dim Files = Directory.GetFiles(Zone).OrderBy(Function(F) F).ToArray()
+        Assert.Equal(282L + 28 + 100 * 4012 + 3 * 20, New FileInfo(Files(0)).Length)
+        Dim Header As String = File.ReadAllText(Files(2), System.Text.Encoding.GetEncoding(28591))
+        Assert.Equal(4012, Header.Length - Header.IndexOf("<DD>") - 4)
+        Dim DxiIn As New DXI_In
+        DxiIn.ReadHeader(Files(1))
+        Assert.Equal({101, 102}, {DxiIn.IdSweepMin(3), DxiIn.IdSweepMax(3)})
+        DxiIn = New DXI_In
+        DxiIn.Load(Files(0))
+        Dim Offset As Long = 0, J2(15) As Short
+        DxiIn.GetData(DxiIn.CurrentRec, 1, 3, Offset, J2)
+        DxiIn.GetBScan(2, 1, 3, 1, 4, Offset, J2)
+        Assert.Equal(New Short() {0, 1, 2, 3, -11, -12, -13, -14, -21, -22, -23, -24, -31, -32, -33, -34}, J2)
+
+        ' Samples of 4 bytes are stored whole, as Single.
+        Out.Init(Zone, 1, {0, 2}, {0, 2}, 4, "Test", 1, 1, New Collection)
+        Out.AddSweep(False, 2, 1, 1, 1, New Short() {0, -3, 700})
+        Out.WriteFileScan()
+        Dim Bytes() As Byte = File.ReadAllBytes(Directory.GetFiles(Zone).OrderBy(Function(F) F).Last())
+        Assert.Equal({-3.0F, 700.0F}, {BitConverter.ToSingle(Bytes, 296 + 12), BitConverter.ToSingle(Bytes, 296 + 16)})
+        Directory.Delete(Zone, True)
+    End Sub
+
+    <Fact>
+    Public Sub CScanFileLayers()
+        ' A C-scan of 3 sweeps by 2 rows and 4 layers, cell i of layer l holding 100 l + i: the
+        ' maximum over layers 2 and 3 (0 to 0.1 m past the first) from sweep 2 is layer 3's.
+        Dim FileName As String = Path.GetTempFileName()
+        Dim DxiIn As New DXI_In
+        DxiIn.WriteHeaderCScan(FileName, 3, 2, 4, 0.02, 0.1, 0.1, New Single(3) {})
+        For L As Integer = 1 To 4
+            DxiIn.WriteFileCScan(FileName, 3, 2, L, Enumerable.Range(100 * L, 7).Select(Function(V) CShort(V)).ToArray())
+        Next
+        Dim NSweeps As Integer = 2, J2() As Short = Nothing
+        DxiIn.GetCScan(FileName, 3, 2, NSweeps, 0, 0.1, J2)
+        Assert.Equal(New Short() {303, 304, 305, 306}, J2.Skip(1).Take(4))
+        File.Delete(FileName)
+    End Sub
+
 End Class

@@ -230,11 +230,11 @@ Module DXI_General_Module
             Next
         Next
 
-        ' The file is always Max__Bytes long; bytes after ID are zeroed so data left in the shared
+        ' The file is always Max__Bytes long; bytes from ID on are zeroed so data left in the shared
         ' buffer by an earlier, larger scan is not written.
-        Do While ID < Max__Bytes - 1
-            ID = ID + 1
+        Do While ID < Max__Bytes
             DataBytes(ID) = 0
+            ID = ID + 1
         Loop
 
         My.Computer.FileSystem.WriteAllBytes(FileScan, DataBytes, False)

@@ -25,96 +25,96 @@ Public Class DXI_In
     Sub ReadHeader(ByVal File_Name As String)
         FileName = File_Name   ' faccio opera di memoria
         'leggo il file e lo salvo nell'array HeaderBytes
-        Dim fs As FileStream = File.OpenRead(FileName)
-        Dim HeaderBytes() As Byte
-        ReDim HeaderBytes(281)
-        Dim i As Integer
-        MaxChannels = 0
+        Using fs As FileStream = File.OpenRead(FileName)
+            Dim HeaderBytes() As Byte
+            ReDim HeaderBytes(281)
+            Dim i As Integer
+            MaxChannels = 0
 
-        For i = 0 To 281
-            HeaderBytes(i) = fs.ReadByte()
-        Next i
-        'salva version
-        Version = System.Text.Encoding.Default.GetString(HeaderBytes, 2, 2)
-        Dim ss As String
-        Dim ChNr As Int32
-        Dim ch As Integer
-        Dim ProcessingRecordLenght As Integer
-        Dim str As String
+            For i = 0 To 281
+                HeaderBytes(i) = fs.ReadByte()
+            Next i
+            'salva version
+            Version = System.Text.Encoding.Default.GetString(HeaderBytes, 2, 2)
+            Dim ss As String
+            Dim ChNr As Int32
+            Dim ch As Integer
+            Dim ProcessingRecordLenght As Integer
+            Dim str As String
 
-        i = 4
-        Do While i < 281
-            ss = System.Text.Encoding.Default.GetString(HeaderBytes, i, 2)
-            i += 2
-            Select Case ss
-                Case "SW"        '"SW" Id of Swath  (Integer 2 bytes)
-                    IdSwath = BitConverter.ToInt16(HeaderBytes, i)
-                    i = 2 + i
-                Case "SC"    '"SC" Id of Scan  (Integer 2 bytes)
-                    IDScan = BitConverter.ToInt16(HeaderBytes, i)
-                    i = 2 + i
-                Case "CF"   '"CF" Configuration File Name (ASCII 256 bytes)
-                    ConfigName = System.Text.Encoding.Default.GetString(HeaderBytes, i, 256)
-                    i = 256 + i
-                Case "TY"    '"TY" Data Type   (0:RADS, 1:ASCII, 2:Integer, 4:single) (Integer 2 bytes)
-                    SingleDataBytes = BitConverter.ToInt16(HeaderBytes, i)
-                    i = 2 + i
-                Case "NC"     '"NC" Number of COnIParameters   <--- FACOLTATIVO
-                    nChannels = BitConverter.ToInt16(HeaderBytes, i)
-                    If nChannels < 0 Or nChannels > UBound(nSamplers) Then
-                        fs.Close()
-                        Throw New InvalidDataException("Invalid number of channels in " & FileName)
-                    End If
-                    i = 2 + i
-                Case "NP"     '"NP" Number of Processing Records   <--- FACOLTATIVO
-                    ch = BitConverter.ToInt16(HeaderBytes, i)
-                    If ch < 0 Then
-                        fs.Close()
-                        Throw New InvalidDataException("Invalid number of processing records in " & FileName)
-                    End If
-                    i = 2 + i
-            End Select
-        Loop
-        ProcessingRecordLenght = nChannels * 14 + ch * 130 - 1
-        ProcessingSteps.Clear()
+            i = 4
+            Do While i < 281
+                ss = System.Text.Encoding.Default.GetString(HeaderBytes, i, 2)
+                i += 2
+                Select Case ss
+                    Case "SW"        '"SW" Id of Swath  (Integer 2 bytes)
+                        IdSwath = BitConverter.ToInt16(HeaderBytes, i)
+                        i = 2 + i
+                    Case "SC"    '"SC" Id of Scan  (Integer 2 bytes)
+                        IDScan = BitConverter.ToInt16(HeaderBytes, i)
+                        i = 2 + i
+                    Case "CF"   '"CF" Configuration File Name (ASCII 256 bytes)
+                        ConfigName = System.Text.Encoding.Default.GetString(HeaderBytes, i, 256)
+                        i = 256 + i
+                    Case "TY"    '"TY" Data Type   (0:RADS, 1:ASCII, 2:Integer, 4:single) (Integer 2 bytes)
+                        SingleDataBytes = BitConverter.ToInt16(HeaderBytes, i)
+                        i = 2 + i
+                    Case "NC"     '"NC" Number of COnIParameters   <--- FACOLTATIVO
+                        nChannels = BitConverter.ToInt16(HeaderBytes, i)
+                        If nChannels < 0 Or nChannels > UBound(nSamplers) Then
+                            fs.Close()
+                            Throw New InvalidDataException("Invalid number of channels in " & FileName)
+                        End If
+                        i = 2 + i
+                    Case "NP"     '"NP" Number of Processing Records   <--- FACOLTATIVO
+                        ch = BitConverter.ToInt16(HeaderBytes, i)
+                        If ch < 0 Then
+                            fs.Close()
+                            Throw New InvalidDataException("Invalid number of processing records in " & FileName)
+                        End If
+                        i = 2 + i
+                End Select
+            Loop
+            ProcessingRecordLenght = nChannels * 14 + ch * 130 - 1
+            ProcessingSteps.Clear()
 
-        ReDim HeaderBytes(ProcessingRecordLenght)
-        For i = 0 To ProcessingRecordLenght
-            HeaderBytes(i) = fs.ReadByte()
-        Next
-        i = 0
-        'per il processing salvo in strings i dati dei parametri
-        While i < ProcessingRecordLenght
-            ss = System.Text.Encoding.Default.GetString(HeaderBytes, i, 2)
-            i += 2
-            Select Case ss
-                Case "CH"
-                    ChNr = BitConverter.ToInt16(HeaderBytes, i)
-                    If ChNr < 0 Or ChNr > UBound(nSamplers) Then
-                        fs.Close()
-                        Throw New InvalidDataException("Invalid channel number in " & FileName)
-                    End If
-                    MaxChannels = Math.Max(ChNr, MaxChannels)
-                    i += 2
-                    nSamplers(ChNr) = BitConverter.ToInt16(HeaderBytes, i)
-                    If nSamplers(ChNr) < 0 Then
-                        fs.Close()
-                        Throw New InvalidDataException("Invalid number of samples in " & FileName)
-                    End If
-                    i += 2
-                    IdSweepMin(ChNr) = BitConverter.ToInt32(HeaderBytes, i)
-                    i += 4
-                    IdSweepMax(ChNr) = BitConverter.ToInt32(HeaderBytes, i)
-                    i += 4
-                Case "PR"
-                    str = System.Text.Encoding.Default.GetString(HeaderBytes, i, 128)
-                    ProcessingSteps.Add(str)
-                    i = i + 128
-            End Select
-        End While
-        StartDataRec = ProcessingRecordLenght + 281
-        CurrentRec = StartDataRec + 2
-        fs.Close()
+            ReDim HeaderBytes(ProcessingRecordLenght)
+            For i = 0 To ProcessingRecordLenght
+                HeaderBytes(i) = fs.ReadByte()
+            Next
+            i = 0
+            'per il processing salvo in strings i dati dei parametri
+            While i < ProcessingRecordLenght
+                ss = System.Text.Encoding.Default.GetString(HeaderBytes, i, 2)
+                i += 2
+                Select Case ss
+                    Case "CH"
+                        ChNr = BitConverter.ToInt16(HeaderBytes, i)
+                        If ChNr < 0 Or ChNr > UBound(nSamplers) Then
+                            fs.Close()
+                            Throw New InvalidDataException("Invalid channel number in " & FileName)
+                        End If
+                        MaxChannels = Math.Max(ChNr, MaxChannels)
+                        i += 2
+                        nSamplers(ChNr) = BitConverter.ToInt16(HeaderBytes, i)
+                        If nSamplers(ChNr) < 0 Then
+                            fs.Close()
+                            Throw New InvalidDataException("Invalid number of samples in " & FileName)
+                        End If
+                        i += 2
+                        IdSweepMin(ChNr) = BitConverter.ToInt32(HeaderBytes, i)
+                        i += 4
+                        IdSweepMax(ChNr) = BitConverter.ToInt32(HeaderBytes, i)
+                        i += 4
+                    Case "PR"
+                        str = System.Text.Encoding.Default.GetString(HeaderBytes, i, 128)
+                        ProcessingSteps.Add(str)
+                        i = i + 128
+                End Select
+            End While
+            StartDataRec = ProcessingRecordLenght + 281
+            CurrentRec = StartDataRec + 2
+        End Using
     End Sub
     ' sub per caricare tutto il file dxi nel buffer 1 byte-
     Public Sub Load(ByVal File_Name As String)
@@ -213,7 +213,7 @@ Public Class DXI_In
                 End If
                 IDSweep = IDSweep + 1
             Else
-                i = i + 10 + nSamplers(IdChannel) * SingleDataBytes
+                i = i + 10 + nSamplers(ScanIdChannel) * SingleDataBytes
             End If
         Loop
 
@@ -446,7 +446,7 @@ Public Class DXI_In
             deltak = 1
         End If
 
-        PsiPointer = 256 + CampX * 4 + ((Iniziok - 1) * CampX * CampY + (IdSWeepMin - 1) * CampY) * 2
+        PsiPointer = 257 + CampX * 4 + (Iniziok - 1) * (CampX * CampY * 2 + 1) + (IdSWeepMin - 1) * CampY * 2
         ReDim J2Buffer(ScanElements)
         For i = 1 To ScanElements
             J2Buffer(i) = 0
@@ -463,7 +463,7 @@ Public Class DXI_In
                     k = k + 2
                     If Estratto > J2Buffer(i) Then J2Buffer(i) = Estratto
                 Next
-                PsiPointer = PsiPointer + CampX * CampY * 2
+                PsiPointer = PsiPointer + CampX * CampY * 2 + 1
             Next
         End Using
         ReDim ElementLetti(0)
@@ -567,7 +567,7 @@ Public Class DXI_In
 
         If CurrentRec < NRecMax - 16 Then
             GetData = 1
-            CurrentRec = NRec + 12 + (IdSample1 - 1) * SingleDataBytes
+            CurrentRec = NRec + (IdSample1 - 1) * SingleDataBytes
             CurrentRec = CurrentRec + 2
             CurrentRec = CurrentRec + 2
             CurrentRec = CurrentRec + 4

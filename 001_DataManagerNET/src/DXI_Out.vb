@@ -29,6 +29,7 @@ Public Class DXI_Out
                     ByVal Config_Name As String, ByVal Id_Swath As Integer, ByVal Id_Scan As Integer, ByVal Processing_Steps As Collection)
 
         Dim i As Integer
+        Dim MaxSamplers As Integer = 0
 
         ZonePath = Zone_Path
 
@@ -51,15 +52,16 @@ Public Class DXI_Out
         For i = 1 To nChannels
             IdChannel(i) = Id_Channel(i)
             nSamplers(IdChannel(i)) = n_Samplers(i)
+            MaxSamplers = Math.Max(MaxSamplers, n_Samplers(i))
             IdSweepMin(IdChannel(i)) = 0
             IdSweepMax(IdChannel(i)) = 0
         Next i
 
         SingleDataBytes = Single_DataBytes
         ' Each sweep record is 12 bytes (2 tag, 2 channel id, 4 wheel, 4 clock) plus its samples.
-        ' The size uses the count stored for channel id 1 at 2 bytes per sample: 512 samples gives
-        ' 1036 bytes per sweep and 33,152,000 for 32000 sweeps.
-        ReDim DataBytes(CLng((nSamplers(1) * 2 + 12) * MaxSweep))
+        ' The size uses the largest channel's count at SingleDataBytes per sample: 512 samples of
+        ' 2 bytes give 1036 bytes per sweep and 33,152,000 for 32000 sweeps.
+        ReDim DataBytes(CLng((MaxSamplers * SingleDataBytes + 12) * MaxSweep))
 
         ' Steps go into this instance's own collection, so later additions or removals in the
         ' caller's collection do not change the headers.
@@ -74,7 +76,7 @@ Public Class DXI_Out
 
     Public Function AddSweep(ByVal Interpolated As Boolean, ByVal IdChannel As Integer, ByVal IdSweep As Long, ByVal ClockCounter As Integer, ByVal WheelCounter As Integer, ByVal J2Buffer() As Short) As Integer
 
-        Dim i As Integer
+        Dim i, k As Integer
         Dim BytesSweepWheel() As Byte
         Dim BytesSweepClock() As Byte
 
@@ -121,12 +123,13 @@ Public Class DXI_Out
 
         For i = 1 To nSamplers(IdChannel)
             DataToWrite = BitConverter.GetBytes(J2Buffer(i))
-            DataBytes(Pointer) = DataToWrite(0)
-            ' Only a size of 2 keeps the high byte. Any other size stores just the low byte while
-            ' Pointer still advances by SingleDataBytes.
-            If SingleDataBytes = 2 Then
-                DataBytes(Pointer + 1) = DataToWrite(1)
-            End If
+            ' A size of 4 stores the sample as a Single, as the header's TY tag names it, and 8 as
+            ' a Double.
+            If SingleDataBytes = 4 Then DataToWrite = BitConverter.GetBytes(CSng(J2Buffer(i)))
+            If SingleDataBytes = 8 Then DataToWrite = BitConverter.GetBytes(CDbl(J2Buffer(i)))
+            For k = 0 To SingleDataBytes - 1
+                DataBytes(Pointer + k) = DataToWrite(k)
+            Next k
             Pointer = Pointer + SingleDataBytes
         Next i
 
@@ -175,11 +178,11 @@ Public Class DXI_Out
         ' Mid drops the leading 1 of 1000000 + IdFile, giving a six-digit zero-padded number such
         ' as 000001. Probing from 1 picks the lowest free number, so numbers freed by deleted
         ' files are reused.
-        FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".scan"
+        FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
 
         While My.Computer.FileSystem.FileExists(FileSourceName) = True
             IdFile = IdFile + 1
-            FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".scan"
+            FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
         End While
 
         ' The upper bound equals the last byte written: 282 fixed bytes (0 to 281), then 14 per
@@ -308,16 +311,19 @@ Public Class DXI_Out
         My.Computer.FileSystem.WriteAllBytes(FileSourceName, FileHeader, False)
 
         'scrive i dati nel file
-        ReDim BytesPadding(Pointer)
+        ReDim BytesPadding(Pointer - 1)
 
-        For iChannel = 0 To Pointer
+        For iChannel = 0 To Pointer - 1
             BytesPadding(iChannel) = DataBytes(iChannel)
         Next iChannel
         My.Computer.FileSystem.WriteAllBytes(FileSourceName, BytesPadding, True)
 
-        ' The next file gets the following scan id. IdSweepMin and IdSweepMax are not reset, so
-        ' later headers keep the minimum recorded since Init.
+        ' The next file gets the following scan id, and its header the sweep ids of its own sweeps.
         IDScan = IDScan + 1
+        For iChannel = 1 To nChannels
+            IdSweepMin(IdChannel(iChannel)) = 0
+            IdSweepMax(IdChannel(iChannel)) = 0
+        Next iChannel
 
         Pointer = 0
         SweepCounter = 0
@@ -350,11 +356,11 @@ Public Class DXI_Out
 
         IdFile = 1
 
-        FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".scan"
+        FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
 
         While My.Computer.FileSystem.FileExists(FileSourceName) = True
             IdFile = IdFile + 1
-            FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".scan"
+            FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
         End While
 
 
@@ -381,15 +387,19 @@ Public Class DXI_Out
 
         My.Computer.FileSystem.WriteAllText(FileSourceName, StringHeader, False)
 
-        ReDim BytesCharacter(Pointer)
+        ReDim BytesCharacter(Pointer - 1)
 
-        For iChannel = 0 To Pointer
+        For iChannel = 0 To Pointer - 1
             BytesCharacter(iChannel) = DataBytes(iChannel)
         Next iChannel
         My.Computer.FileSystem.WriteAllBytes(FileSourceName, BytesCharacter, True)
 
 
         IDScan = IDScan + 1
+        For iChannel = 1 To nChannels
+            IdSweepMin(IdChannel(iChannel)) = 0
+            IdSweepMax(IdChannel(iChannel)) = 0
+        Next iChannel
 
         Pointer = 0
         SweepCounter = 0

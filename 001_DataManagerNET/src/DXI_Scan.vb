@@ -421,7 +421,7 @@ Friend Class DXI_Scan
             I = 1
             ' Each step name takes a fixed 128 bytes, padded with zeros.
             Do
-                If I < Len(ProcessingSteps.Item(J)) Then
+                If I <= Len(ProcessingSteps.Item(J)) Then
                     BufVersion = System.Text.Encoding.Default.GetBytes(Mid(ProcessingSteps.Item(J), I, 1))
                     Buffer(Id + I) = BufVersion(0)
                 Else
