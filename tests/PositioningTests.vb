@@ -51,7 +51,8 @@ Public Class PositioningTests
     Public Sub MarkersThroughTheBendOfAStreet()
         ' Without GPS, along a street from (451200, 5012600) that turns from heading (0.8, 0.6) to
         ' (0.28, 0.96) after 6 m, the markers (every 2 cycles) lie 0.04 m apart through the
-        ' rounded corner, and GetMarker answers at the start of the swath.
+        ' rounded corner; GetMarker answers at the start of the swath (before it, no error), and
+        ' GetTimeStamps between the last two markers, whose C-scan is not ready, at their sweeps.
         Dim Zone As String = ""
         Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1, 64)
         Dim DM As DataManager = NewDataManager(Config, Zone)
@@ -64,6 +65,11 @@ Public Class PositioningTests
         Assert.All(Enumerable.Range(2, N - 2), Sub(I) Assert.InRange(Math.Sqrt((X(I) - X(I - 1)) ^ 2 + (Y(I) - Y(I - 1)) ^ 2), 0.039, 0.041))
         DM.GetMarker(1, 0, MarkerId, CoeffDistance, SweepsBetweenMarkers)
         Assert.Equal((1, 0.0F), (MarkerId, CoeffDistance))
+        DM.GetMarker(1, -0.1F, MarkerId, CoeffDistance, SweepsBetweenMarkers)
+        Dim TS() As Double = Nothing, CampX As Integer
+        Assert.Equal(-1, DM.GetCscan(1, 1, 1, N - 1, N, 0, 2, CampX, Nothing))
+        DM.GetTimeStamps(1, 1, N - 1, N, CampX, TS)
+        Assert.Equal({0, 3.96, 3.97}, TS.Select(Function(V) Math.Round(V, 3)))
         DM.EndACQ()
         Directory.Delete(Path.GetDirectoryName(Zone), True)
     End Sub
@@ -126,6 +132,7 @@ Public Class PositioningTests
     Public Sub VelocityToolsOnTheLiveSwath()
         Dim Zone As String = ""
         Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1)
+        Config.GetChannel(3).XCell = 0.04F
         Dim DM As DataManager = NewDataManager(Config, Zone)
         Dim Ch As GPR_SYSTEM_Channel = Config.GetChannel(1)
         ' A pipe across the swath at X 1 m, 0.3 m deep, in soil of the radar's 1e8 m/s.
@@ -164,18 +171,23 @@ Public Class PositioningTests
 
     ''' <summary>
     ''' The fusion of channels 1 and 2 (processed, X 0.2 to 1.8 m, from 0.25 m down) is channel 1
-    ''' down to 0.5 m and channel 2 from 0.51 m on.
+    ''' down to 0.5 m and channel 2 from 0.51 m on. Fused with channel 1 (B(4)), channel 3, whose X
+    ''' and depth cells are twice channel 1's, gives there its cell that holds the middle of each
+    ''' sample.
     ''' </summary>
     Private Sub AssertFusedAtHalfAMetre(ByVal DM As DataManager)
-        Dim B(2)() As Int16, CampX, CampDepth As Integer, Depth() As Single = Nothing, XMin, XCell, DepthMin, DepthCell As Single
-        DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth, DepthMin, DepthCell)
-        For Ch As Integer = 0 To 2
+        Dim B(4)() As Int16, CampX, CampDepth(4) As Integer, Depth() As Single = Nothing, XMin, XCell, DepthMin, DepthCell As Single
+        DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth(0), DepthMin, DepthCell)
+        For Ch As Integer = 0 To 4
             Dim XA As Single = 0.2F, XB As Single = 1.8F
-            If Ch = 0 Then DM.GetBscan(1, 2, 2, XA, XB, 0.25, 1, CampX, CampDepth, Depth, B(0)) Else DM.GetBscan(Ch, 2, XA, XB, 0.25, 1, CampX, CampDepth, Depth, B(Ch))
+            If Ch Mod 4 = 0 Then DM.GetBscan(1, 2 + Ch \ 4, 2, XA, XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch)) Else DM.GetBscan(Ch, 2, XA, XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch))
         Next
-        For K As Integer = 1 To CampX * CampDepth
-            Dim D As Single = (CInt(0.25F / DepthCell) + (K - 1) Mod CampDepth) * DepthCell
-            If D <= 0.5 Or D >= 0.51 Then Assert.Equal(B(If(D <= 0.5, 1, 2))(K), B(0)(K))
+        For K As Integer = 1 To CampX * CampDepth(0)
+            Dim N As Integer = CInt(0.25F / DepthCell) + (K - 1) Mod CampDepth(0), D As Single = N * DepthCell
+            If D <= 0.5 Or D >= 0.51 Then
+                Assert.Equal(B(If(D <= 0.5, 1, 2))(K), B(0)(K))
+                Assert.Equal(If(D <= 0.5, B(1)(K), B(3)(((2 * ((K - 1) \ CampDepth(0)) + 1) \ 4) * CampDepth(3) + (2 * N + 1) \ 4 - CInt(0.125F / DepthCell) + 1)), B(4)(K))
+            End If
         Next
     End Sub
 

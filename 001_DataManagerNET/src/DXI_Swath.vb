@@ -34,6 +34,7 @@ Class DXI_Swath
     Private LastMarker2 As Integer
     Private LastX1 As Single
     Private LastX2 As Single
+    Private LastIdChan As Integer
 
     Public Sub Init(ByRef System_Config As GPRConfigurationNET.GPR_System_Configuration, ByVal Max_SamplersForSweep As Integer, ByVal Zone_Path As String, ByRef Processing_Steps As Collection, ByRef Swath As Swath)
         Dim J As Integer
@@ -327,6 +328,7 @@ Class DXI_Swath
         Dim IdSampleStart1 As Integer
         Dim IdSampleStart2 As Integer
         Dim IdSample1 As Integer
+        Dim IdSample2 As Integer
         Dim IdSample As Integer
         Dim J As Integer
         Dim J2Buffer1() As Short
@@ -361,7 +363,7 @@ Class DXI_Swath
         ' caller passed them.
         If XMax > XMin Then
             Offset1 = (XMin - XStart1) / XCell
-            Offset2 = (XMin - XStart2) / XCell
+            Offset2 = (XMin - XStart2) / DepthCell
             XCell = Min(XCell, DepthCell)
             CampX = (XMax - XMin) / XCell
             CampDepth = CampDepth1
@@ -372,17 +374,19 @@ Class DXI_Swath
             I = 0
             ReDim J2Buffer(CampX * CampDepth)
             IdSample1 = Max(DepthMin / Me.DepthCell(IdChannel1) + 1, 1)
+            IdSample2 = Max(DepthMin / Me.DepthCell(IdChannel2) + 1, 1)
             For J = 1 To CampX
-                IdSampleStart1 = (J + Offset1 - 1) * CampDepth
-                IdSampleStart2 = (J + Offset2 - 1) * CampDepth
+                ' Each channel gives the column whose cell holds the middle of column J, and
+                ' channel 2 the sample whose cell holds the middle of channel 1's sample.
+                IdSampleStart1 = (Offset1 + Int((J - 0.5) * XCell / Me.XCell(IdChannel1))) * CampDepth1
+                IdSampleStart2 = (Offset2 + Int((J - 0.5) * XCell / Me.XCell(IdChannel2))) * CampDepth2
                 For IdSample = 1 To CampDepth
                     IdSampleStart1 += 1
-                    IdSampleStart2 += 1
                     I += 1
                     ' CFusion1 and CFusion2 weight the two channels per depth sample, from the
                     ' window's first sample. The output holds CampDepth samples for each column
                     ' in turn, and the depth axis comes from channel 1.
-                    J2Buffer(I) = CFusion1(IdSample1 + IdSample - 1) * J2Buffer1(IdSampleStart1) + CFusion2(IdSample1 + IdSample - 1) * J2Buffer2(IdSampleStart2)
+                    J2Buffer(I) = CFusion1(IdSample1 + IdSample - 1) * J2Buffer1(IdSampleStart1) + CFusion2(IdSample1 + IdSample - 1) * J2Buffer2(IdSampleStart2 + Min(Max(Int((IdSample1 + IdSample - 1.5) * Me.DepthCell(IdChannel1) / Me.DepthCell(IdChannel2)) + 2 - IdSample2, 1), CampDepth2))
                 Next
             Next
         End If
@@ -575,8 +579,6 @@ Class DXI_Swath
         Dim TotSample As Integer
         Dim IdOffset As Long
 
-        Me.LastMarker1 = IdMarker1
-        Me.LastMarker2 = IdMarker2
         GetCscan = -1
         Camp_X = 0
         If Me.NScans = 0 Then Exit Function
@@ -614,6 +616,9 @@ Class DXI_Swath
         Camp_X = ((TReal_On_Marker2 - TReal_On_Marker1) / XCell(IdChan)) + 1
         LastX1 = TReal_On_Marker1
         LastX2 = TReal_On_Marker2
+        Me.LastMarker1 = IdMarker1
+        Me.LastMarker2 = IdMarker2
+        Me.LastIdChan = IdChan
         If Camp_X <= 0 Then Exit Function
         TotSample = Camp_X * CA.Channels.Count
         ReDim J2Buffer(TotSample)
@@ -676,13 +681,16 @@ Class DXI_Swath
             End If
         Next
 
-        ' When the markers match the last range GetCscan was asked for, the X range it cached
-        ' is reused instead of searching timestamps again.
-        If IdMarker1 = Me.LastMarker1 And IdMarker2 = Me.LastMarker2 Then
+        ' When the markers and channel match the last range GetCscan computed, the X range it
+        ' cached is reused instead of searching timestamps again. No usable range gives no
+        ' timestamps.
+        If IdMarker1 = Me.LastMarker1 And IdMarker2 = Me.LastMarker2 And IdChan = Me.LastIdChan Then
             X1 = Me.LastX1
             X2 = Me.LastX2
-        Else
-            Me.GetInterval(IdChan, MySwath.TrajectoryManager.Points(IdMarker1).Time, MySwath.TrajectoryManager.Points(IdMarker2).Time - 0.0001, X1, X2)
+        ElseIf Not Me.GetInterval(IdChan, MySwath.TrajectoryManager.Points(IdMarker1).Time, MySwath.TrajectoryManager.Points(IdMarker2).Time - 0.0001, X1, X2) Then
+            CampX = 0
+            ReDim TimeStamp(0)
+            Exit Sub
         End If
         CampX = ((X2 - X1) / Me.XCell(IdChan)) + 1
         ReDim TimeStamp(CampX)
@@ -977,7 +985,7 @@ Class DXI_Swath
         IdLoopSample = 0
         For IdY = 1 To CampY
             For I = 1 To CampX
-                XCont = Cell + (I - 1) * CScanArray(ChannelIdMax).XCell
+                XCont = CScanArray(ChannelIdMax).X(I)
                 IdLoopSample = IdLoopSample + 1
                 ' J2Buffer is laid out row by row, one row of CampX values per channel, which
                 ' matches the row layout GetCscan produces.
@@ -1006,7 +1014,7 @@ Class DXI_Swath
         IdSweep = (TCoord - Me.XOffset(IdChannel)) / Me.XCell(IdChannel) + 1
         DeltaTimeStamp = 0
 
-        If IdSweep < Me.MyTimeStamp(IdChannel).IdSweepMax Then
+        If IdSweep >= Me.MyTimeStamp(IdChannel).IdSweepMin And IdSweep < Me.MyTimeStamp(IdChannel).IdSweepMax Then
             DeltaTimeStamp = Me.MyTimeStamp(IdChannel).TimeStamp(IdSweep + 1) - Me.MyTimeStamp(IdChannel).TimeStamp(IdSweep)
         End If
 

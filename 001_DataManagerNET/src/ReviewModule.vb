@@ -275,6 +275,7 @@ Module ReviewModule
         Dim x1, x2 As Integer
         Dim iDepth As Integer
         Dim iDepth1 As Integer
+        Dim iDepth2 As Integer
         Dim XMin1, XMin2 As Single
         Dim XMax1, XMax2 As Single
         Dim Dx1, Dx2 As Single
@@ -299,9 +300,11 @@ Module ReviewModule
         Call GetBscan(IdChannel1, DataType, XMin1, XMax1, DepthMin, DepthMax, l1, CampDepthc1, Depth1, J2B1)
         'Acquisisce canale 2
         Call GetBscan(IdChannel2, DataType, XMin2, XMax2, DepthMin, DepthMax, l2, CampDepthc2, Depth2, J2B2)
+        ' The window's first sample of channel 2, to which its call snapped DepthMin.
+        iDepth2 = DepthMin / ChannelDepthCell(IdChannel2, DataType) + 1
         'Calcola il delta x tra un pixel e l'altro
-        Dx1 = (XMax1 - XMin1) / l1
-        Dx2 = (XMax2 - XMin2) / l2
+        Dx1 = (XMax1 - XMin1) / (l1 - 1)
+        Dx2 = (XMax2 - XMin2) / (l2 - 1)
 
         'Cerca range comune
         XMin = Math.Max(XMin1, XMin2)
@@ -313,10 +316,10 @@ Module ReviewModule
 
             'Calcola indice di partenza
             i1 = (XMin - XMin1) / Dx1
-            i2 = (XMin - XMin2) / Dx1
+            i2 = (XMin - XMin2) / Dx2
             'Calcola numero punti da Visualizzare
             app = System.Math.Min(Dx1, Dx2)
-            CampX = (XMax - XMin) / app
+            CampX = (XMax - XMin) / app + 1
             'Imposta Depth
             CampDepth = CampDepthc1
 
@@ -332,16 +335,17 @@ Module ReviewModule
 
             For x1 = 1 To CampX
 
-                ' Column c starts right after (c-1)*CampDepth, and the inner loop pre-increments
-                ' because the buffers are 1-based.
-                ValL1 = ((x1 + i1 - 1) * CampDepth)
-                ValL2 = ((x1 + i2 - 1) * CampDepth)
+                ' Column c of a channel starts right after (c-1) times its depth count, and the
+                ' inner loop pre-increments because the buffers are 1-based. Each channel gives
+                ' the column whose cell holds the middle of column x1, and channel 2 the sample
+                ' whose cell holds the middle of channel 1's sample.
+                ValL1 = ((i1 + Int((x1 - 0.5) * app / Dx1)) * CampDepth)
+                ValL2 = ((i2 + Int((x1 - 0.5) * app / Dx2)) * CampDepthc2)
 
                 For iDepth = 1 To CampDepth
                     ValL1 = ValL1 + 1
-                    ValL2 = ValL2 + 1
                     l = l + 1
-                    J2Buffer(l) = CFusion1(iDepth1 + iDepth - 1) * J2B1(ValL1) + CFusion2(iDepth1 + iDepth - 1) * J2B2(ValL2)
+                    J2Buffer(l) = CFusion1(iDepth1 + iDepth - 1) * J2B1(ValL1) + CFusion2(iDepth1 + iDepth - 1) * J2B2(ValL2 + System.Math.Min(System.Math.Max(Int((iDepth1 + iDepth - 1.5) * ChannelDepthCell(IdChannel1, DataType) / ChannelDepthCell(IdChannel2, DataType)) + 2 - iDepth2, 1), CampDepthc2))
                 Next iDepth
             Next x1
 
