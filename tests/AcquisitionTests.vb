@@ -163,4 +163,26 @@ Public Class AcquisitionTests
         Directory.Delete(Path.GetDirectoryName(Zone), True)
     End Sub
 
+    <Fact>
+    Public Sub LargerChannelFillsScanBlock()
+        ' The VV channel has 1024 samples, the HH channel before it 64. The sweeps of 1100 cycles are
+        ' stored in blocks, the VV sweeps read back as fed on both sides of a block's end, and EndACQ
+        ' writes the last, partly filled block.
+        Dim Config As New GPR_System_Configuration
+        Config.Name = "Test"
+        Config.AddDAD(0, "127.0.0.1", 0, 0, 1, 400, 400, 0)
+        AddArrayAntenna(Config, 600, 0, 1, 0.1, 40, 64, False)
+        AddArrayAntenna(Config, 200, 90, 1, 0.1, 80, 1024, True)
+        Config.SetGeometry()
+        Dim Zone As String = Nothing
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        RunAcquisition(DM, Config, 1100, KeepOpen:=True)
+        Dim XMin As Single = 9.9, XMax As Single = 10.1, CampX, CampDepth As Integer
+        Dim Depth() As Single = Nothing, Value() As Short = Nothing
+        DM.GetBscan(2, 1, XMin, XMax, 0, 9, CampX, CampDepth, Depth, Value)
+        Assert.Equal(Enumerable.Range(495, CampX).SelectMany(Function(C) FedSweep(Config, Config.GetChannel(2), C).Skip(1)).Prepend(0S), Value)
+        DM.EndACQ()
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
 End Class

@@ -45,8 +45,12 @@ Friend Class DXI_Scan
         ' fixed bytes, 14 per channel and 130 per processing step (2 for "PR" plus 128 for the
         ' name). For example, 4 channels and 2 steps give 282 + 56 + 260 = 598 bytes.
         CurrentRec = 282 + SystemConfig.Channels.Count * 14 + ProcessingSteps.Count * 130
-        ' The sample buffer is sized from channel 0's sample count only.
-        MaxCamp = MaxSweep * SystemConfig.Channels(0).NSamples
+        ' The sample buffer is sized from the largest channel's sample count.
+        Dim MaxSamples As Integer = 0
+        For I = 0 To SystemConfig.Channels.Count - 1
+            MaxSamples = Math.Max(MaxSamples, SystemConfig.Channels(I).NSamples)
+        Next I
+        MaxCamp = MaxSweep * MaxSamples
         ReDim MyLongJ2Buffer(MaxCamp), MySweeps(MaxSweep)
         For I = 0 To SystemConfig.Channels.Count - 1
             Dim IdCh As Integer = SystemConfig.Channels(I).Id
@@ -73,8 +77,12 @@ Friend Class DXI_Scan
         ProcessingSteps = Processing_Steps
         SWeepCounter = 0
         CurrentRec = 282 + SystemConfig.Channels.Count * 14 + ProcessingSteps.Count * 130
-        MaxCamp = MaxSweep * SystemConfig.Channels(0).NSamples
-        ReDim MyLongJ2Buffer(MaxSweep * SystemConfig.Channels(0).NSamples), MySweeps(MaxSweep)
+        Dim MaxSamples As Integer = 0
+        For I As Integer = 0 To SystemConfig.Channels.Count - 1
+            MaxSamples = Math.Max(MaxSamples, SystemConfig.Channels(I).NSamples)
+        Next I
+        MaxCamp = MaxSweep * MaxSamples
+        ReDim MyLongJ2Buffer(MaxCamp), MySweeps(MaxSweep)
         For I As Integer = 0 To SystemConfig.Channels.Count - 1
             Dim IdCh As Integer = SystemConfig.Channels(I).Id
             Channels(IdCh) = New DXI_Channel

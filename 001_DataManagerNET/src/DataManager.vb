@@ -803,8 +803,12 @@ Public Class DataManager
         GC.Collect()
         Swath = New Swath
 
-        ' The sample count of the first configured channel is used for every channel.
-        DXI_General_Module.StartAcq(MySystemConfig.Channels.Count, MySystemConfig.Channels.Item(0).NSamples())
+        ' The file buffer is sized from the largest channel's sample count, so every sweep fits.
+        Dim MaxSamples As Integer = 0
+        For I = 0 To MySystemConfig.Channels.Count - 1
+            MaxSamples = Math.Max(MaxSamples, MySystemConfig.Channels.Item(I).NSamples())
+        Next
+        DXI_General_Module.StartAcq(MySystemConfig.Channels.Count, MaxSamples)
 
         ' The position history is reset unless internal positioning is on and a line zero has been
         ' set through SetLineZero.
