@@ -167,7 +167,7 @@ Public Class AcquisitionTests
     Public Sub LargerChannelFillsScanBlock()
         ' The VV channel has 1024 samples, the HH channel before it 64. The sweeps of 1100 cycles are
         ' stored in blocks, the VV sweeps read back as fed on both sides of a block's end, and EndACQ
-        ' writes the last, partly filled block.
+        ' writes the last, partly filled block, which ProcessThisSwath reads again.
         Dim Config As New GPR_System_Configuration
         Config.Name = "Test"
         Config.AddDAD(0, "127.0.0.1", 0, 0, 1, 400, 400, 0)
@@ -182,6 +182,9 @@ Public Class AcquisitionTests
         DM.GetBscan(2, 1, XMin, XMax, 0, 9, CampX, CampDepth, Depth, Value)
         Assert.Equal(Enumerable.Range(495, CampX).SelectMany(Function(C) FedSweep(Config, Config.GetChannel(2), C).Skip(1)).Prepend(0S), Value)
         DM.EndACQ()
+        ' The raw recordings replay into the swath.
+        DM.ProcessThisSwath(1)
+        Assert.True(File.Exists(Path.Combine(Zone, "Log0001.txt")))
         Directory.Delete(Path.GetDirectoryName(Zone), True)
     End Sub
 

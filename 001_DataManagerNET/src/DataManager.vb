@@ -1409,8 +1409,12 @@ Public Class DataManager
         Dim ClockCounter As Int32
         Dim WheelStepCounter As Int32
         Dim Code As Int32 = 0
-        ' The buffer is sized from the first channel's sample count.
-        Dim PData(MySystemConfig.Channels(0).NSamples) As Int16
+        ' The buffer is sized from the largest channel's sample count.
+        Dim MaxSamples As Integer = 0
+        For i = 0 To MySystemConfig.Channels.Count - 1
+            MaxSamples = Math.Max(MaxSamples, MySystemConfig.Channels(i).NSamples)
+        Next
+        Dim PData(MaxSamples) As Int16
         CurrentRec = 0
         NData = 0
         FileNp = ""
