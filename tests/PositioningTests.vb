@@ -196,4 +196,89 @@ Public Class PositioningTests
         Directory.Delete(Path.GetDirectoryName(Zone), True)
     End Sub
 
+    <Fact>
+    Public Sub LinesAlongStreetsWithAStraightOrShortSegment()
+        ' Streets from (100, 200) that go straight on through a point at T 5.05, heading (0.6, 0.8)
+        ' or along X, and one that turns from (0.6, 0.8) to (0.8, 0.6) after 0.55 m.
+        Dim DM As New DataManager
+        Dim Direction As String = "", N As Integer, X(), Y(), Z() As Double
+        For Each S As Double() In {New Double() {103.03, 204.04, 109, 212}, New Double() {105.05, 200, 112, 200}, New Double() {100.33, 200.44, 108.33, 206.44}}
+            DM.SetLineZero(3, {0, 100, S(0), S(2)}, {0, 200, S(1), S(3)}, {0, 0, 0, 0})
+            DM.DefineGrid(10, 1, 1, 0.5)
+            DM.GetGridTrajectory(13, Direction, N, X, Y, Z)
+            ' Line 13, at L 0.5: each step of at most 0.1 m leads on along the street, and the
+            ' line ends 10 m from its start.
+            Dim U As Double = Math.Sqrt((S(2) - 100) ^ 2 + (S(3) - 200) ^ 2)
+            Assert.All(Enumerable.Range(2, N - 1), Sub(I) Assert.InRange(((X(I) - X(I - 1)) * (S(2) - 100) + (Y(I) - Y(I - 1)) * (S(3) - 200)) / U, 0.001, 0.11))
+            Assert.InRange(Math.Sqrt((X(N) - X(1)) ^ 2 + (Y(N) - Y(1)) ^ 2), 9.98, 10.001)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TopHyperboleAtTheEndAndBottomOfTheScan()
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1)
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        ' A pipe across at X 1.9 m, 0.1 m before the last sweep, and 2.8 m deep, near the bottom
+        ' of the 0-3 m window, which holds fewer samples than the VV channel's 4 m.
+        RunAcquisition(DM, Config, 101, PipeX:=1.9, PipeDepth:=2.8)
+        Dim X As Single = 1.9F, Depth As Single = 2.8F, PropVel As Single = 0
+        DM.GetTopHyperbole(3, X, Depth, PropVel)
+        Assert.InRange(X, 1.84F, 1.94F)
+        Assert.InRange(Depth, 2.75F, 2.9F)
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+    <Fact>
+    Public Sub TopHyperboleOnAFadingLayerKeepsThePoint()
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1)
+        Dim DM As DataManager = NewDataManager(Config, Zone)
+        ' A layer rising 0.4 m per metre from 1.2 m deep at X 0, fading out from X 0.7 m on: no
+        ' point of it is taken as the top of a hyperbola.
+        DM.StartACQ()
+        DM.SynchronizeClock(GpsTime0, Clock0)
+        For C As Integer = 0 To 100
+            For Each Ch As GPR_SYSTEM_Channel In Config.Channels
+                Dim XC As Single = C * Ch.XCell
+                DM.AddSweep(Ch.Id, 0, Clock0 + C * 1000, 30000 + C * CInt(Ch.XCell / Config.Encoder.WheelStep), MakeSweep(Ch.NSamples, CSng(1 / (Ch.Freq_MHz * 1000000.0 * Ch.YTimeCell)), DirectSample, C, New PointF(DirectSample + (1.2F - 0.4F * XC) / Ch.YCell, CSng(1.5 * Math.Exp(-4 * Math.Max(XC - 0.7, 0))))))
+            Next
+        Next
+        DM.EndACQ()
+        Dim X As Single = 0.9F, Depth As Single = 0.6F, PropVel As Single = 0
+        DM.GetTopHyperbole(3, X, Depth, PropVel)
+        Assert.InRange(X, 0.88F, 0.92F)
+        Assert.InRange(Depth, 0.58F, 0.62F)
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
+    <Fact>
+    Public Sub TrajectoryKeepsItsLastSlotForTheEnd()
+        ' A long acquisition: 60001 wheel markers 1 m apart, then its end.
+        Dim TM As New TrajectoryManager, LZ As New LineZero, Pos As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".pos")
+        LZ.InitDefault()
+        TM.SetLineZero(LZ)
+        TM.ResetData()
+        For I As Integer = 1 To 60001
+            TM.AddRadarCoord(I, I)
+        Next
+        TM.EndPhase(60002, Pos)
+        Assert.Equal(60000, TM.NMarkers)
+        File.Delete(Pos)
+    End Sub
+
+    <Fact>
+    Public Sub SwathStartsItsNextPassAfterResetData()
+        Dim Zone As String = ""
+        Dim Config As GPR_System_Configuration = TwoArrayConfiguration(2, 1, 64)
+        NewDataManager(Config, Zone)
+        Dim S As New Swath
+        S.NewAcquisition(Config, False, Zone, 1)
+        S.ResetData()
+        S.NewAcquisition(Config, False, Zone, 2)
+        Assert.Equal(3, S.AcqScan.NBscans)
+        S.ResetData()
+        Directory.Delete(Path.GetDirectoryName(Zone), True)
+    End Sub
+
 End Class

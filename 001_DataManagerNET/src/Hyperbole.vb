@@ -245,11 +245,11 @@ Public Class Hyperbole
     Private Function Data_GetValue(ByVal IdSweep As Integer, ByVal IdSample As Integer) As Single
         Dim PData As Integer
         ' Samples are stored sweep by sweep, CampDepth per sweep, 1-based. Sweep 3, sample 5 with
-        ' CampDepth 100 gives index 205. Indices outside 1..Camp read as zero, so the window may
-        ' run past the scan edges.
+        ' CampDepth 100 gives index 205. Indices outside 1..Camp, or samples below CampDepth, read
+        ' as zero, so the window may run past the scan edges.
         PData = (IdSweep - 1) * CampDepth + IdSample
         Data_GetValue = 0.0
-        If PData <= Camp And PData > 0 Then Data_GetValue = ValueStandard(PData)
+        If PData <= Camp And PData > 0 And IdSample <= CampDepth Then Data_GetValue = ValueStandard(PData)
     End Function
 
 
@@ -269,8 +269,9 @@ Public Class Hyperbole
         IdSample1 = CInt(IdSample - Lambda / MyChannel.YCell)
         IdSample2 = CInt(IdSample + Lambda / MyChannel.YCell)
         IdSWeep1 = Math.Max(IdSWeep1, 1)
+        IdSweep2 = Math.Min(IdSweep2, CampX)
         IdSample1 = Math.Max(IdSample1, 1)
-        IdSample2 = Math.Min(IdSample2, MyChannel.NSamples)
+        IdSample2 = Math.Min(IdSample2, CampDepth)
 
     End Sub
 
@@ -396,7 +397,7 @@ Public Class Hyperbole
         For I = 1 To Points.Count
             ' The sum of signs gives the majority polarity. On a tie it is zero, AuxR is never
             ' negative, and no point is rejected.
-            RifPhase = RifPhase + Points.Item(I).value / Math.Abs(Points.Item(I).Value)
+            RifPhase = RifPhase + Math.Sign(Points.Item(I).value)
         Next
 
         For I = Points.Count To 1 Step -1
@@ -477,8 +478,10 @@ Public Class Hyperbole
 
     Private Sub AverageTop(ByRef IdSweep As Integer, ByRef IDSample As Integer)
 
-        Dim I, N As Integer
+        Dim I, N, IdSweep0, IdSample0 As Integer
 
+        IdSweep0 = IdSweep
+        IdSample0 = IDSample
         IdSweep = 0
         IDSample = 0
         N = 0
@@ -490,9 +493,10 @@ Public Class Hyperbole
             End If
         Next
         ' Assigning to an Integer rounds to nearest, with halves going to even. If no point is
-        ' valid, the result is sweep 0, sample 0.
+        ' valid, the centre stays where it was.
         IdSweep = IdSweep / Math.Max(N, 1)
         IDSample = IDSample / Math.Max(N, 1)
+        If N = 0 Then IdSweep = IdSweep0 : IDSample = IdSample0
 
     End Sub
 

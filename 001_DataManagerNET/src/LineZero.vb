@@ -232,19 +232,24 @@ Public Class LineZero
     End Sub
 
     ''' <summary>
-    ''' Meeting point of the line through a1, a2 and the line through b1, b2, in slope-intercept
-    ''' form. The 1e-9 terms only keep vertical or parallel lines from dividing by zero.
+    ''' Meeting point of the line through a1, a2 and the line through b1, b2, found as the fraction
+    ''' Ma of the step from a1 to a2, so vertical lines need no care. Lines parallel to within 1e-4
+    ''' in the cross product Qa of the two steps (each about 0.4 long) are taken as one straight
+    ''' line, and the point halfway between a2 and b1 is returned.
     ''' </summary>
     Private Sub IntersectionPoint(ByVal Xa1 As Double, ByVal Ya1 As Double, ByVal Xa2 As Double, ByVal Ya2 As Double, _
                                   ByVal Xb1 As Double, ByVal Yb1 As Double, ByVal Xb2 As Double, ByVal Yb2 As Double, _
                                   ByRef X As Double, ByRef Y As Double)
-        Dim Ma, Qa, Mb, Qb As Double
-        Ma = (Ya2 - Ya1) / (Xa2 - Xa1 + 0.000000001)
-        Qa = Ya1 - Ma * Xa1
-        Mb = (Yb2 - Yb1) / (Xb2 - Xb1 + 0.000000001)
-        Qb = Yb1 - Mb * Xb1
-        X = (Qa - Qb) / (Mb - Ma + 0.000000001)
-        Y = Ma * X + Qa
+        Dim Ma, Qa As Double
+        Qa = (Xa2 - Xa1) * (Yb2 - Yb1) - (Ya2 - Ya1) * (Xb2 - Xb1)
+        If Abs(Qa) > 0.0001 Then
+            Ma = ((Xb1 - Xa1) * (Yb2 - Yb1) - (Yb1 - Ya1) * (Xb2 - Xb1)) / Qa
+            X = Xa1 + Ma * (Xa2 - Xa1)
+            Y = Ya1 + Ma * (Ya2 - Ya1)
+        Else
+            X = (Xa2 + Xb1) / 2
+            Y = (Ya2 + Yb1) / 2
+        End If
     End Sub
 
     ''' <summary>
@@ -266,6 +271,8 @@ Public Class LineZero
         Dim Yt As Double
 
         Dim Dab As Double
+        Dim R As Single
+        Dim Straight As Boolean
 
         Dim Xp As Double()
         Dim Yp As Double()
@@ -283,15 +290,18 @@ Public Class LineZero
         Dim Count As Integer = 0
 
         For Id = 2 To Camp - 1
-            ' Takes points 1 before and 1 after the corner. A segment shorter than 1 puts them in
-            ' the neighbouring segment.
-            GetUtmPositionOnZeroLine(Camp, X, Y, Xs, Xs(Id) - 1, Xa, Ya)
-            GetUtmPositionOnZeroLine(Camp, X, Y, Xs, Xs(Id) + 1, Xb, Yb)
+            ' Takes points R = 1 before and after the corner, R less where the line starts or ends
+            ' sooner. A shorter segment inside the line puts them in the neighbouring segment.
+            R = Min(1, Min(Xs(Id) - Xs(1), Xs(Camp) - Xs(Id)))
+            GetUtmPositionOnZeroLine(Camp, X, Y, Xs, Xs(Id) - R, Xa, Ya)
+            GetUtmPositionOnZeroLine(Camp, X, Y, Xs, Xs(Id) + R, Xb, Yb)
 
             Xt = (Xa + Xb) / 2
             Yt = (Ya + Yb) / 2
 
-            ' The arc centre lies 8 from the corner, on the side of the chord midpoint.
+            ' The arc centre lies 8 from the corner, on the side of the chord midpoint. A corner
+            ' within 0.001 of the midpoint is straight, and its points stay on the chord.
+            Straight = Sqrt((Xt - X(Id)) ^ 2 + (Yt - Y(Id)) ^ 2) < 0.001
             ExtrapolatePoint(X(Id), Y(Id), Xt, Yt, 8, XCorner, YCorner)
 
             Dab = Sqrt((Xa - XCorner) ^ 2 + (Ya - YCorner) ^ 2)
@@ -305,7 +315,7 @@ Public Class LineZero
                 V2 = 1 - V1
                 Xt = (V1 * Xa + V2 * Xb)
                 Yt = (V1 * Ya + V2 * Yb)
-                ExtrapolatePoint(XCorner, YCorner, Xt, Yt, Dab, Xp(Count), Yp(Count))
+                If Straight Then Xp(Count) = Xt : Yp(Count) = Yt Else ExtrapolatePoint(XCorner, YCorner, Xt, Yt, Dab, Xp(Count), Yp(Count))
                 XPoly.Add(Xp(Count))
                 YPoly.Add(Yp(Count))
             Next

@@ -34,6 +34,8 @@ Friend Class Swath
         Dim CollProcStep As Collection = New Collection
 
 
+        ' A new copy, since ResetData releases the one of the previous pass.
+        Me.MySystemConfig = New GPR_System_Configuration
         Me.MySystemConfig.InitFromObj(SystemConfig)
 
         ' Mirrors the channel offsets before the data levels and AcqScan are initialised with

@@ -6,7 +6,7 @@ Imports GPRConfigurationNET
 ''' <summary>
 ''' Keeps the survey-line path as markers in Points(1) to Points(NMarkers); slot 0 is never used.
 ''' New markers are built in slot NMarkers + 1 before NMarkers is raised, so NMarkers must stay
-''' below Max__Markers.
+''' below Max__Markers: the adds stop at Max__Markers - 1, which leaves EndPhase its slot.
 ''' </summary>
 Public Class TrajectoryManager
 
@@ -334,7 +334,7 @@ Public Class TrajectoryManager
             Points(NMarkers).YH = YH
             Points(NMarkers).ZH = ZH
             Points(NMarkers).DataAcquiring = DataAcquiring
-            Points(NMarkers).Index = NMarkers + 1
+            Points(NMarkers).Index = NMarkers
 
             ModuleGeographical.UpdateLastMarker(Points(NMarkers).Time, Points(NMarkers).XH, Points(NMarkers).YH, Points(NMarkers).ZH)
         Else
@@ -351,9 +351,10 @@ Public Class TrajectoryManager
                 Dato = Math.Sqrt((Points(NMarkers).XH - XH) * (Points(NMarkers).XH - XH) + (Points(NMarkers).YH - YH) * (Points(NMarkers).YH - YH))
                 Tempo = Dato / Delta
 
-                ' Tempo is distance over elapsed time. A fix that breaks either limit stays in the
-                ' spare slot without being counted, and returns &H82.
-                If (Tempo < Max_Trj_Acceleration) And Dato > Min_Markers_Range_GPS Then
+                ' Tempo is distance over elapsed time. A fix that breaks either limit, or comes when
+                ' the trajectory is full, stays in the spare slot without being counted, and returns
+                ' &H82.
+                If (Tempo < Max_Trj_Acceleration) And Dato > Min_Markers_Range_GPS And NMarkers + 1 < Max__Markers Then
                     Points(NMarkers + 1).Index = NMarkers + 1
                     NMarkers = NMarkers + 1
 
@@ -371,7 +372,7 @@ Public Class TrajectoryManager
     ''' <summary>
     ''' For encoder use, Xs is a distance along LineZero. The first point is always kept. Later
     ''' points are kept only if they are more than Min_Markers_Range_NoGPS from the last kept
-    ''' marker, and there is no time check.
+    ''' marker and the trajectory has room, and there is no time check.
     ''' </summary>
     Public Sub AddRadarCoord(ByVal TimeStamp As Double, ByVal Xs As Single)
 
@@ -388,7 +389,7 @@ Public Class TrajectoryManager
             NMarkers = NMarkers + 1
         Else
             Dato = Math.Sqrt((Points(NMarkers).XH - Points(NMarkers + 1).XH) * (Points(NMarkers).XH - Points(NMarkers + 1).XH) + (Points(NMarkers).YH - Points(NMarkers + 1).YH) * (Points(NMarkers).YH - Points(NMarkers + 1).YH))
-            If Dato > Min_Markers_Range_NoGPS Then
+            If Dato > Min_Markers_Range_NoGPS And NMarkers + 1 < Max__Markers Then
                 ModuleGeographical.UpdateLastMarker(Points(NMarkers + 1).Time, Points(NMarkers + 1).XH, Points(NMarkers + 1).YH, Points(NMarkers + 1).ZH)
                 NMarkers = NMarkers + 1
             End If
