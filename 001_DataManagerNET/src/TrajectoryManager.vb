@@ -194,49 +194,50 @@ Public Class TrajectoryManager
 
             NFileR = FreeFile()
             FileOpen(NFileR, FileGec, OpenMode.Input)
+            Try
+                String_Read = ""
+                ' If a file has no <VALID_MARKERS_SWEEP> line, LineInput reaches the end of the file
+                ' and raises an error; the file is closed all the same.
+                While String_Read <> "<VALID_MARKERS_SWEEP>"
+                    String_Read = LineInput(NFileR)
+                    If String_Read = "<INVERTED DIRECTION>" Then
+                        LineZero.CurrentInversion = True
+                    End If
+                    If String_Read = "<ACQ PULL>" Then
+                        AcqRadarPull = True
+                    End If
+                    If String_Read = "<GPS ENABLED>" Then
+                        GPSEnabled = True
+                    End If
+                    If String_Read = "<T DIRECTION>" Then
+                        LineZero.CurrentDirection = "T"
+                    End If
+                    If String_Read = "<T/L COORDINATES>" Then
+                        Input(NFileR, LineZero.CurrentTCoord0)
+                        Input(NFileR, LineZero.CurrentLCoord0)
+                    End If
+                    If String_Read = "<UTM_ZONE>" Then
+                        Input(NFileR, ZoneUTM)
+                        Input(NFileR, HemisphereUTM)
+                    End If
+                    If String_Read = "<SYNCHRO>" Then
+                        Input(NFileR, ReferenceTimeStamp)
+                        Input(NFileR, ReferenceRadarTimeStamp)
+                    End If
+                End While
 
-            String_Read = ""
-            ' If a file has no <VALID_MARKERS_SWEEP> line, LineInput reaches the end of the file
-            ' and raises an error.
-            While String_Read <> "<VALID_MARKERS_SWEEP>"
-                String_Read = LineInput(NFileR)
-                If String_Read = "<INVERTED DIRECTION>" Then
-                    LineZero.CurrentInversion = True
-                End If
-                If String_Read = "<ACQ PULL>" Then
-                    AcqRadarPull = True
-                End If
-                If String_Read = "<GPS ENABLED>" Then
-                    GPSEnabled = True
-                End If
-                If String_Read = "<T DIRECTION>" Then
-                    LineZero.CurrentDirection = "T"
-                End If
-                If String_Read = "<T/L COORDINATES>" Then
-                    Input(NFileR, LineZero.CurrentTCoord0)
-                    Input(NFileR, LineZero.CurrentLCoord0)
-                End If
-                If String_Read = "<UTM_ZONE>" Then
-                    Input(NFileR, ZoneUTM)
-                    Input(NFileR, HemisphereUTM)
-                End If
-                If String_Read = "<SYNCHRO>" Then
-                    Input(NFileR, ReferenceTimeStamp)
-                    Input(NFileR, ReferenceRadarTimeStamp)
-                End If
-            End While
-
-            Input(NFileR, NMarkers)
-            For i = 1 To NMarkers
-                Points(i) = New Marker
-                Input(NFileR, Points(i).Time)
-                Input(NFileR, Points(i).XH)
-                Input(NFileR, Points(i).YH)
-                Input(NFileR, Points(i).ZH)
-                Points(i).DataAcquiring = True
-            Next i
-
-            FileClose(NFileR)
+                Input(NFileR, NMarkers)
+                For i = 1 To NMarkers
+                    Points(i) = New Marker
+                    Input(NFileR, Points(i).Time)
+                    Input(NFileR, Points(i).XH)
+                    Input(NFileR, Points(i).YH)
+                    Input(NFileR, Points(i).ZH)
+                    Points(i).DataAcquiring = True
+                Next i
+            Finally
+                FileClose(NFileR)
+            End Try
 
         End If
 
@@ -270,24 +271,25 @@ Public Class TrajectoryManager
 
             NFileR = FreeFile()
             FileOpen(NFileR, FileGec_0, OpenMode.Input)
+            Try
+                String_Read = ""
 
-            String_Read = ""
-
-            While String_Read <> "<VALID_MARKERS_SWEEP>"
-                String_Read = LineInput(NFileR)
-                If String_Read = "<INVERTED DIRECTION>" Then
-                    InvertedDirection = True
-                End If
-                If String_Read = "<T DIRECTION>" Then
-                    Direction = "T"
-                End If
-                If String_Read = "<T/L COORDINATES>" Then
-                    Input(NFileR, TCoord)
-                    Input(NFileR, LCoord)
-                End If
-            End While
-
-            FileClose(NFileR)
+                While String_Read <> "<VALID_MARKERS_SWEEP>"
+                    String_Read = LineInput(NFileR)
+                    If String_Read = "<INVERTED DIRECTION>" Then
+                        InvertedDirection = True
+                    End If
+                    If String_Read = "<T DIRECTION>" Then
+                        Direction = "T"
+                    End If
+                    If String_Read = "<T/L COORDINATES>" Then
+                        Input(NFileR, TCoord)
+                        Input(NFileR, LCoord)
+                    End If
+                End While
+            Finally
+                FileClose(NFileR)
+            End Try
 
         End If
 
