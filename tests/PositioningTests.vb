@@ -170,23 +170,24 @@ Public Class PositioningTests
     End Sub
 
     ''' <summary>
-    ''' The fusion of channels 1 and 2 (processed, X 0.2 to 1.8 m, from 0.25 m down) is channel 1
+    ''' The fusion of channels 1 and 2 (processed, X 0.22 to 1.975 m, from 0.25 m down) is channel 1
     ''' down to 0.5 m and channel 2 from 0.51 m on. Fused with channel 1 (B(4)), channel 3, whose X
     ''' and depth cells are twice channel 1's, gives there its cell that holds the middle of each
-    ''' sample.
+    ''' sample, though its window starts off channel 1's grid (H channel 1 cells before the fusion's).
     ''' </summary>
     Private Sub AssertFusedAtHalfAMetre(ByVal DM As DataManager)
-        Dim B(4)() As Int16, CampX, CampDepth(4) As Integer, Depth() As Single = Nothing, XMin, XCell, DepthMin, DepthCell As Single
+        Dim B(4)() As Int16, CampX, CampDepth(4) As Integer, Depth() As Single = Nothing, XA(4), XB, XMin, XCell, DepthMin, DepthCell As Single
         DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth(0), DepthMin, DepthCell)
         For Ch As Integer = 0 To 4
-            Dim XA As Single = 0.2F, XB As Single = 1.8F
-            If Ch Mod 4 = 0 Then DM.GetBscan(1, 2 + Ch \ 4, 2, XA, XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch)) Else DM.GetBscan(Ch, 2, XA, XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch))
+            XA(Ch) = 0.22F : XB = 1.975F
+            If Ch Mod 4 = 0 Then DM.GetBscan(1, 2 + Ch \ 4, 2, XA(Ch), XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch)) Else DM.GetBscan(Ch, 2, XA(Ch), XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch))
         Next
+        Dim H As Integer = CInt((XA(4) - XA(3)) / 0.02F), H1 As Integer = CInt((XA(4) - XA(1)) / 0.02F)
         For K As Integer = 1 To CampX * CampDepth(0)
-            Dim N As Integer = CInt(0.25F / DepthCell) + (K - 1) Mod CampDepth(0), D As Single = N * DepthCell
+            Dim N As Integer = CInt(0.25F / DepthCell) + (K - 1) Mod CampDepth(0), D As Single = N * DepthCell, Col As Integer = (K - 1) \ CampDepth(0)
             If D <= 0.5 Or D >= 0.51 Then
                 Assert.Equal(B(If(D <= 0.5, 1, 2))(K), B(0)(K))
-                Assert.Equal(If(D <= 0.5, B(1)(K), B(3)(((2 * ((K - 1) \ CampDepth(0)) + 1) \ 4) * CampDepth(3) + (2 * N + 1) \ 4 - CInt(0.125F / DepthCell) + 1)), B(4)(K))
+                Assert.Equal(If(D <= 0.5, B(1)(K + H1 * CampDepth(0)), B(3)(((2 * H + 2 * Col + 1) \ 4) * CampDepth(3) + (2 * N + 1) \ 4 - CInt(0.125F / DepthCell) + 1)), B(4)(K))
             End If
         Next
     End Sub

@@ -333,8 +333,8 @@ Class DXI_Swath
         Dim J As Integer
         Dim J2Buffer1() As Short
         Dim J2Buffer2() As Short
-        Dim Offset1 As Integer
-        Dim Offset2 As Integer
+        Dim Offset1 As Single
+        Dim Offset2 As Single
         Dim XCell As Single
         Dim XStart1 As Single
         Dim XStart2 As Single
@@ -378,8 +378,8 @@ Class DXI_Swath
             For J = 1 To CampX
                 ' Each channel gives the column whose cell holds the middle of column J, and
                 ' channel 2 the sample whose cell holds the middle of channel 1's sample.
-                IdSampleStart1 = (Offset1 + Int((J - 0.5) * XCell / Me.XCell(IdChannel1))) * CampDepth1
-                IdSampleStart2 = (Offset2 + Int((J - 0.5) * XCell / Me.XCell(IdChannel2))) * CampDepth2
+                IdSampleStart1 = Int(Offset1 + (J - 0.5) * XCell / Me.XCell(IdChannel1)) * CampDepth1
+                IdSampleStart2 = Int(Offset2 + (J - 0.5) * XCell / Me.XCell(IdChannel2)) * CampDepth2
                 For IdSample = 1 To CampDepth
                     IdSampleStart1 += 1
                     I += 1

@@ -280,7 +280,7 @@ Module ReviewModule
         Dim XMax1, XMax2 As Single
         Dim Dx1, Dx2 As Single
         Dim app As Single
-        Dim i1, i2 As Integer
+        Dim i1, i2 As Single
         Dim ValL1 As Integer 'Indice per il Buffer di Lettura
         Dim ValL2 As Integer 'Indice per il Buffer di Lettura
 
@@ -339,8 +339,8 @@ Module ReviewModule
                 ' inner loop pre-increments because the buffers are 1-based. Each channel gives
                 ' the column whose cell holds the middle of column x1, and channel 2 the sample
                 ' whose cell holds the middle of channel 1's sample.
-                ValL1 = ((i1 + Int((x1 - 0.5) * app / Dx1)) * CampDepth)
-                ValL2 = ((i2 + Int((x1 - 0.5) * app / Dx2)) * CampDepthc2)
+                ValL1 = (Int(i1 + (x1 - 0.5) * app / Dx1) * CampDepth)
+                ValL2 = (Int(i2 + (x1 - 0.5) * app / Dx2) * CampDepthc2)
 
                 For iDepth = 1 To CampDepth
                     ValL1 = ValL1 + 1
