@@ -176,10 +176,11 @@ Public Class PositioningTests
     ''' sample, though its window starts off channel 1's grid (H channel 1 cells before the fusion's).
     ''' </summary>
     Private Sub AssertFusedAtHalfAMetre(ByVal DM As DataManager)
-        Dim B(4)() As Int16, CampX, CampDepth(4) As Integer, Depth() As Single = Nothing, XA(4), XB, XMin, XCell, DepthMin, DepthCell As Single
+        Dim B(4)() As Int16, CampX, CampDepth(4) As Integer, Depth() As Single = Nothing, XA(4), XMin, XCell, DepthMin, DepthCell As Single
         DM.GetBscanInfo(1, 2, CampX, XMin, XCell, CampDepth(0), DepthMin, DepthCell)
         For Ch As Integer = 0 To 4
-            XA(Ch) = 0.22F : XB = 1.975F
+            Dim XB As Single = 1.975F
+            XA(Ch) = 0.22F
             If Ch Mod 4 = 0 Then DM.GetBscan(1, 2 + Ch \ 4, 2, XA(Ch), XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch)) Else DM.GetBscan(Ch, 2, XA(Ch), XB, 0.25, 1, CampX, CampDepth(Ch), Depth, B(Ch))
         Next
         Dim H As Integer = CInt((XA(4) - XA(3)) / 0.02F), H1 As Integer = CInt((XA(4) - XA(1)) / 0.02F)
