@@ -75,7 +75,7 @@ Finepassaggio:
         Dim FreePoints As New Collection
         Dim MyTarget As Target
         Dim MyPoint As Point
-        Dim MyTargets As Target
+        Dim NewTarget As Target
 
 
         For PointIndex = 1 To NewPoints.Count
@@ -120,14 +120,14 @@ Finepassaggio:
 
             If TargetId = 0 Then
 
-                MyTargets = New Target
-                MyTargets.Id = TargetUtility.GetTargetIndex()
+                NewTarget = New Target
+                NewTarget.Id = TargetUtility.GetTargetIndex()
                 TargetIndex = TargetIndex + 1
-                MyTargets.Init()
-                MyTargets.Direction = "L"
-                MyTargets.Points.Add(Point1)
-                MyTargets.ComputeLength()
-                FinalTargets.Add(MyTargets)
+                NewTarget.Init()
+                NewTarget.Direction = "L"
+                NewTarget.Points.Add(Point1)
+                NewTarget.ComputeLength()
+                FinalTargets.Add(NewTarget)
 
             Else
                 MyTarget = FinalTargets(TargetId)

@@ -24,22 +24,22 @@ Friend Class TrackTPipes
 
         Dim Slope As Single
         Dim Npoints As Long
-        Dim IArray() As Integer
-        Dim value, V2, V1, Y As Single
+        Dim RowShift() As Integer
+        Dim value, V2, V1, TanSlope As Single
         Dim Target As Target
         Dim P As Point
 
         Npoints = 0
 
-        ReDim IArray(3)
+        ReDim RowShift(3)
 
         Static Initialized As Boolean = True
         If Initialized = True Then
-            IArray(1) = 0
+            RowShift(1) = 0
             ' The three vertical placements of the window are unshifted, shifted down half its
             ' height and shifted up half. Example: CampY 10 gives 0, -5 and 5.
-            IArray(2) = (-CScan.CampY) / 2
-            IArray(3) = CScan.CampY / 2
+            RowShift(2) = (-CScan.CampY) / 2
+            RowShift(3) = CScan.CampY / 2
 
             '       Compute the slope table
             Npoints = 0
@@ -55,10 +55,10 @@ Friend Class TrackTPipes
 
             Npoints = 0
             For Slope = -60 * Math.PI / 180 To 60 * Math.PI / 180 Step 5 * Math.PI / 180
-                Y = Math.Tan(Slope)
+                TanSlope = Math.Tan(Slope)
                 For Jy = 1 To CScan.CampY
                     Npoints = Npoints + 1
-                    V2 = CScan.YOffset(Jy) * Y
+                    V2 = CScan.YOffset(Jy) * TanSlope
                     V1 = Math.Sqrt(V2 * V2 + CScan.YOffset(Jy) * CScan.YOffset(Jy))
                     ' Column shift in cells for this row at this slope: YOffset*tan(slope)/XCell,
                     ' rounded to an Integer. Example: YOffset 0.5, 45 degrees, XCell 0.1 gives 5
@@ -86,16 +86,16 @@ Friend Class TrackTPipes
 
 
                     NewTarget.X0 = (Ix - 1) * CScan.XCell + CScan.XStart
-                    NewTarget.Y0 = IArray(Iy) * CScan.YCell
+                    NewTarget.Y0 = RowShift(Iy) * CScan.YCell
 
                     For Jy = 1 To CScan.CampY
                         Npoints = Npoints + 1
-                        value = CScan.GetValue(Ix + TPosOffset(Npoints), Jy + IArray(Iy))
+                        value = CScan.GetValue(Ix + TPosOffset(Npoints), Jy + RowShift(Iy))
                         If value > 0 Then
                             P = New Point
                             P.Value = value
                             P.X = (Ix + TPosOffset(Npoints) - 1) * CScan.XCell + CScan.XStart
-                            P.Y = CScan.YOffset(Jy) + IArray(Iy) * CScan.YCell
+                            P.Y = CScan.YOffset(Jy) + RowShift(Iy) * CScan.YCell
                             P.Depth = GetDepthFromValue(value)
                             P.PropVel = PropVel
                             P.Row = Ix + TPosOffset(Npoints)
