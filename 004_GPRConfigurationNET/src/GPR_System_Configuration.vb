@@ -319,25 +319,19 @@ Public Class GPR_System_Configuration
     End Function
 
     Public Function GetTX(ByVal Id As Integer, ByVal IdAntenna As Integer) As GPR_SYSTEM_RTX
-        Dim TX As GPR_SYSTEM_RTX = Nothing
         Dim Antenna As GPR_SYSTEM_Antenna
 
         ' IdAntenna must exist; otherwise Antenna is Nothing and the next call throws
         ' NullReferenceException.
         Antenna = GetAntenna(IdAntenna)
-        TX = Antenna.GetTX(Id)
-
-        Return TX
+        Return Antenna.GetTX(Id)
     End Function
 
     Public Function GetRX(ByVal Id As Integer, ByVal IdAntenna As Integer) As GPR_SYSTEM_RTX
-        Dim RX As GPR_SYSTEM_RTX = Nothing
         Dim Antenna As GPR_SYSTEM_Antenna
 
         Antenna = GetAntenna(IdAntenna)
-        RX = Antenna.GetRX(Id)
-
-        Return RX
+        Return Antenna.GetRX(Id)
     End Function
 
 
