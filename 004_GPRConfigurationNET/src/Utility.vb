@@ -5,7 +5,7 @@ Public Module Utility
     ''' </summary>
     Public Function LimitedText(ByVal Ndecimal As Integer, ByVal V As Single) As String
         Dim T As Single = V
-        Dim i, Len1 As Integer
+        Dim i As Integer
         Dim Str As String
 
         ' CInt rounds half to even (2.5 with 0 gives 2) and throws OverflowException past the
@@ -28,8 +28,7 @@ Public Module Utility
 Out_Limited_Text:
 
         Str = T
-        Len1 = Len(Str)
-        For i = 1 To Len1
+        For i = 1 To Len(Str)
             If Mid$(Str, i, 1) = "," Then Mid$(Str, i, 1) = "."
         Next
 
