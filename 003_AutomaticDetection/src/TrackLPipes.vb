@@ -22,7 +22,7 @@ Class TrackLPipes
         FinalTargets.Clear()
     End Sub
     Sub Exe()
-        Dim TargetId As Integer
+        Dim I As Integer
         Dim Y As Single
         Dim Ipipe As Integer
 
@@ -30,31 +30,31 @@ Class TrackLPipes
         NewPoints.Clear()
         ' Walk backwards so that removing an inactive track does not shift the indexes of tracks
         ' still to be visited.
-        For TargetId = MyTracks.Count To 1 Step -1
-            MyTracks(TargetId).Update(Me)
+        For I = MyTracks.Count To 1 Step -1
+            MyTracks(I).Update(Me)
             ' An inactive track still hands over its last point before it is removed.
-            MyTracks(TargetId).GetLastPoint(Track__Min_Length, NewPoints)
-            If Not MyTracks(TargetId).Active Then MyTracks.Remove(TargetId)
+            MyTracks(I).GetLastPoint(Track__Min_Length, NewPoints)
+            If Not MyTracks(I).Active Then MyTracks.Remove(I)
         Next
 
         Call PipesDetection(NewPoints)
 
-        TargetId = 0
+        I = 0
         ' Each run of positive values in column CampX starts one new track at the run's middle
         ' row.
-        While TargetId < CScan.CampY
-            TargetId = TargetId + 1
-            If CScan.GetValue(CScan.CampX, TargetId) <= 0 Then
+        While I < CScan.CampY
+            I = I + 1
+            If CScan.GetValue(CScan.CampX, I) <= 0 Then
                 GoTo Finepassaggio
             End If
-            Ipipe = TargetId
+            Ipipe = I
             ' The loop stops on the last positive row of the run.
-            While CScan.GetValue(CScan.CampX, TargetId + 1) > 0 And TargetId < CScan.CampY
-                TargetId = TargetId + 1
+            While CScan.GetValue(CScan.CampX, I + 1) > 0 And I < CScan.CampY
+                I = I + 1
             End While
             ' Rows 10 to 14 give (10+14)/2 = 12; rows 10 to 11 give 10.5, which CInt rounds half
             ' to even, giving 10.
-            Ipipe = CInt((Ipipe + TargetId) / 2)
+            Ipipe = CInt((Ipipe + I) / 2)
             ' Row 1 maps to YMin, and each further row adds YCell.
             Y = (Ipipe - 1) * CScan.YCell + CScan.YMin
 
