@@ -34,17 +34,15 @@ Public Class FormDiagnostic
         CommandResize.Visible = False
     End Sub
     Public Function View() As Integer
-        Dim R As Integer
         Me.Text = Translate("System diagnostic")
         SystemView.AntennaDrawingStyle = GPRConfigurationNET.DrawingStyleEnum.DrawFilled
         SystemView.ChannelDrawingStyle = GPRConfigurationNET.DrawingStyleEnum.DrawFilled
         SystemView.DeviceDrawingStyle = GPRConfigurationNET.DrawingStyleEnum.DrawFilled
         SystemView.Init(Me)
         SystemView.ApplicationType = "DEVICES"
-        R = 0
         SystemView.Draw()
         Show()
-        Return R
+        Return 0
     End Function
     ''' <summary>
     ''' The arrays are read from index 1 up to each count, so each must have an upper bound of at
@@ -142,10 +140,9 @@ Public Class FormDiagnostic
             If Not CommandResize.Enabled Then CommandResize.Enabled = True
             SweepView.View(IdChannel, Camp, YTimeCell, Sweep)
         End If
-        Dim Res As Integer = Status
 
         If Not CommandResize.Visible Then CommandResize.Visible = True
-        Return Res
+        Return Status
     End Function
 
 
@@ -210,8 +207,7 @@ Public Class FormDiagnostic
     End Sub
 
     Private Function ValidData() As Boolean
-        Dim Res As Boolean = True
-        Return Res
+        Return True
     End Function
 
     Private Sub FormDiagnostic_Disposed(sender As Object, e As System.EventArgs) Handles MyBase.Disposed
