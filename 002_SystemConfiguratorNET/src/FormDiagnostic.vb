@@ -105,8 +105,8 @@ Public Class FormDiagnostic
     Public Sub CursorManager(ByVal StatusCode As String, ByVal X As Single, ByVal Y As Single)
         Static CursorId As Integer = 0
         Dim DistXDrw As Single
-        Dim DistYDrw As Single
-        Dim ClosestChannel As Integer
+        Dim MinDistXDrw As Single
+        Dim i As Integer
         Static dbClosestChannel(2) As Integer, TotDbClosestChannel(2) As Integer
         Select Case StatusCode
             Case "UP_LEFT"
@@ -114,13 +114,13 @@ Public Class FormDiagnostic
                 ' wins. For Y = 1.05 with Ys 1.0 and 1.3, the distances are 0.05 and 0.25, so
                 ' channel 1 is chosen. If none is in range, SelectedChannel stays 0 and the combo
                 ' is unchanged.
-                DistYDrw = 0.2
+                MinDistXDrw = 0.2
                 SelectedChannel = 0
-                For ClosestChannel = 1 To myAntennaSystem.Channels.Count
-                    DistXDrw = Math.Abs(Y - myAntennaSystem.Channels(ClosestChannel - 1).Ys)
-                    If DistXDrw < DistYDrw Then
-                        DistYDrw = DistXDrw
-                        SelectedChannel = ClosestChannel
+                For i = 1 To myAntennaSystem.Channels.Count
+                    DistXDrw = Math.Abs(Y - myAntennaSystem.Channels(i - 1).Ys)
+                    If DistXDrw < MinDistXDrw Then
+                        MinDistXDrw = DistXDrw
+                        SelectedChannel = i
                     End If
                 Next
                 If SelectedChannel > 0 Then
