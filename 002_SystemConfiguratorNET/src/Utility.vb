@@ -20,7 +20,7 @@ Module Utility
         Red = Color Mod 256
         APP = Color - Red
         Green = APP / 256 Mod 256
-        APP = Red + CLng(Green) * 256
+        APP = Red + Green * 256
         Blue = (Color - APP) / 256 / 256
     
         R = CInt(Red)
@@ -155,40 +155,26 @@ Ereg:
     
     Public Function ConvXToNewSTND(NDecimal As Integer, Value As Double) As String
     
-        Dim ValCoversion As Double
-        
-        ValCoversion = Value * ConvXToNewStd
-        
-        ConvXToNewSTND = LimitedTextD(NDecimal, ValCoversion)
+        ConvXToNewSTND = LimitedTextD(NDecimal, Value * ConvXToNewStd)
         
     End Function
     
     Public Function ConvNewSTNDToX(TextValue As String) As Double
     
-        Dim ValD As Double
-        ValD = Val(TextValue)
-        
         ' Before InitUnits has set a factor it is 0, and this Double division gives infinity or
         ' NaN rather than an error.
-        ConvNewSTNDToX = ValD / ConvXToNewStd
+        ConvNewSTNDToX = Val(TextValue) / ConvXToNewStd
         
     End Function
     Public Function ConvDepthToNewSTND(NDecimal As Integer, Value As Double) As String
     
-        Dim ValCoversion As Double
-        
-        ValCoversion = Value * ConvDepthToNewStd
-        
-        ConvDepthToNewSTND = LimitedTextD(NDecimal, ValCoversion)
+        ConvDepthToNewSTND = LimitedTextD(NDecimal, Value * ConvDepthToNewStd)
         
     End Function
     
     Public Function ConvNewSTNDToDepth(TextValue As String) As Double
     
-        Dim ValD As Double
-        ValD = Val(TextValue)
-        
-        ConvNewSTNDToDepth = ValD / ConvDepthToNewStd
+        ConvNewSTNDToDepth = Val(TextValue) / ConvDepthToNewStd
         
     End Function
     
