@@ -100,7 +100,7 @@ Public Class SystemDiagnostic
                     ' processed.
                     Try
 
-                        FilterFir(Ch.YTimeCell, CType(100000000, Single), 1500000000, Ch.NSamples, Signal(1))
+                        FilterFir(Ch.YTimeCell, 100000000, 1500000000, Ch.NSamples, Signal(1))
                         ZeroCross(IndexOffset, Ch.NSamples, Signal(1))
                         ' Starts 10 samples before the zero crossing but never below 1, e.g. 25
                         ' gives 15 and 5 gives 1.
