@@ -42,7 +42,6 @@ Friend Class SystemView
     End Sub
     Public Sub DefineStructure(ByVal AntennaSystem As AntennaSystem)
 
-        Dim ApplicationDirectory As String = ApplicationPath
         ' The lists are cleared first so that a new system replaces the old drawing instead of
         ' adding to it.
         MyAntennaModules.Clear()
@@ -57,8 +56,8 @@ Friend Class SystemView
             AddAntennaModule(MyAntennaSystem.Antennas(i))
         Next
         ' The encoder is always added before GPS, so its position in the Collection is fixed at 1.
-        AddDeviceModule(MyAntennaSystem.Encoder, ApplicationDirectory & "\Encoder.png")
-        If MyAntennaSystem.GPSenabled Then AddDeviceModule(MyAntennaSystem.GPS, ApplicationDirectory & "\GPS.png")
+        AddDeviceModule(MyAntennaSystem.Encoder, ApplicationPath & "\Encoder.png")
+        If MyAntennaSystem.GPSenabled Then AddDeviceModule(MyAntennaSystem.GPS, ApplicationPath & "\GPS.png")
     End Sub
     Private Sub AddDeviceModule(ByVal Device As Object, ByVal pictureFilename As String)
         Dim DeviceDraw As New DeviceDrawing
