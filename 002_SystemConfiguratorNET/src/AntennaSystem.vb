@@ -68,9 +68,9 @@ Class AntennaDrawing
 
         ' DrawImage needs a picture, so without one the outline style is forced.
         If IsNothing(Pict1) Then
-            DrawingStyle = 2
+            DrawingStyle = DrawingStyleEnum.DrawDashed
         End If
-        If DrawingStyle = 1 Then
+        If DrawingStyle = DrawingStyleEnum.DrawFilled Then
             ' Faulty wins over Selected, so a faulty antenna gets only the red frame.
             If Faulty Then
                 MyPen = New Pen(Color.Red, 3)
@@ -84,7 +84,7 @@ Class AntennaDrawing
                 e.Graphics.DrawImage(Pict1, Left, Top, Width, Height)
             End If
 
-        ElseIf DrawingStyle = 2 Then
+        ElseIf DrawingStyle = DrawingStyleEnum.DrawDashed Then
             MyPen = New Pen(Color.LightGray, 1)
             e.Graphics.DrawRectangle(MyPen, Left, Top, Width, Height)
             For i = 1 To MyAntenna.MyTx.Count
@@ -101,7 +101,7 @@ Class AntennaDrawing
                 ' Shifting by SizeDot centres the 2*SizeDot circle on the element.
                 XTxF = (-MyAntenna.MyTx(i - 1).Ys - XClipMin) * ParentWidth / (XClipMax - XClipMin) - SizeDot
                 YTxF = (YClipMax - MyAntenna.MyTx(i - 1).Xs) * ParentHeight / (YClipMax - YClipMin) - SizeDot
-                If DrawingStyle = 1 Then
+                If DrawingStyle = DrawingStyleEnum.DrawFilled Then
                     MyHatch = New HatchBrush(HatchStyle.Cross, Color.Gold, Color.Gold)
                 End If
                 e.Graphics.FillEllipse(MyHatch, XTxF, YTxF, 2 * SizeDot, 2 * SizeDot)

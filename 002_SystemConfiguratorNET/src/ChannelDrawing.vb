@@ -56,7 +56,7 @@ Class ChannelDrawing
 
         If DrawingStyle = 0 Then
             Exit Sub
-        ElseIf DrawingStyle = 2 Then
+        ElseIf DrawingStyle = DrawingStyleEnum.DrawDashed Then
             MyPen = New Pen(Color.LightGray, 1)
             MyHatch = New System.Drawing.Drawing2D.HatchBrush(System.Drawing.Drawing2D.HatchStyle.Cross, Color.White, Color.White)
         End If
@@ -67,7 +67,7 @@ Class ChannelDrawing
         Right = Left + Width
         Bottom = Top + Height
         ' Only style 1 fills the box; style 2 leaves a light-gray outline.
-        If DrawingStyle = 1 Then
+        If DrawingStyle = DrawingStyleEnum.DrawFilled Then
             e.Graphics.FillRectangle(MyHatch, Left, Top, Width, Height)
         End If
 

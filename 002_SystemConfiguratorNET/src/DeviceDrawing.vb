@@ -4,6 +4,7 @@ Option Infer Off
 Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms
 Imports System.Math
+Imports GPRConfigurationNET
 
 ''' <summary>
 ''' Draws one device to scale in a view area whose world extent is given by the clip limits on each
@@ -74,10 +75,10 @@ Class DeviceDrawing
         Bottom = Top + Height
 
         ' Without a bitmap, a picture request falls back to the outline.
-        If IsNothing(Pict1) Then DrawingStyle = 2
+        If IsNothing(Pict1) Then DrawingStyle = DrawingStyleEnum.DrawDashed
 
         ' The red border is drawn after the image so it stays on top.
-        If DrawingStyle = 1 Then 'Real
+        If DrawingStyle = DrawingStyleEnum.DrawFilled Then 'Real
             If Selected Then
                 MyPen1 = New Pen(Color.Red, 3)
                 e.Graphics.DrawImage(Pict1, Left, Top, Width, Height)
@@ -86,7 +87,7 @@ Class DeviceDrawing
                 e.Graphics.DrawImage(Pict1, Left, Top, Width, Height)
             End If
 
-        ElseIf DrawingStyle = 2 Then 'Schematic
+        ElseIf DrawingStyle = DrawingStyleEnum.DrawDashed Then 'Schematic
             MyPen1 = New Pen(Color.LightGray, 1)
             e.Graphics.DrawRectangle(MyPen1, Left, Top, Width, Height)
 
@@ -119,7 +120,7 @@ Class DeviceDrawing
             Case 0
                 Exit Sub
 
-            Case 1
+            Case DrawingStyleEnum.DrawFilled
                 If Selected Then
                     MyPen1 = New Pen(Color.Red, 4)
                 Else
@@ -132,7 +133,7 @@ Class DeviceDrawing
                         MyHatchBrush = New HatchBrush(HatchStyle.Cross, Color.LightBlue, Color.LightBlue)
                 End Select
 
-            Case 2
+            Case DrawingStyleEnum.DrawDashed
                 If Selected Then
                     MyPen1 = New Pen(Color.Red, 4)
                 Else

@@ -8,9 +8,9 @@ Friend Class SystemView
     Private MyDeviceModules As New Collection
 
     Public DrawAxisStyle As Integer = 1
-    Public AntennaDrawingStyle As Integer = 1
-    Public ChannelDrawingStyle As Integer = 1
-    Public DeviceDrawingStyle As Integer = 1
+    Public AntennaDrawingStyle As Integer = DrawingStyleEnum.DrawFilled
+    Public ChannelDrawingStyle As Integer = DrawingStyleEnum.DrawFilled
+    Public DeviceDrawingStyle As Integer = DrawingStyleEnum.DrawFilled
 
     Public ApplicationType As String
     Public CommentOnSystemEnabled As Boolean = True
