@@ -34,17 +34,15 @@ Public Class FormDiagnostic
         CommandResize.Visible = False
     End Sub
     Public Function View() As Integer
-        Dim R As Integer
         Me.Text = Translate("System diagnostic")
         SystemView.AntennaDrawingStyle = GPRConfigurationNET.DrawingStyleEnum.DrawFilled
         SystemView.ChannelDrawingStyle = GPRConfigurationNET.DrawingStyleEnum.DrawFilled
         SystemView.DeviceDrawingStyle = GPRConfigurationNET.DrawingStyleEnum.DrawFilled
         SystemView.Init(Me)
         SystemView.ApplicationType = "DEVICES"
-        R = 0
         SystemView.Draw()
         Show()
-        Return R
+        Return 0
     End Function
     ''' <summary>
     ''' The arrays are read from index 1 up to each count, so each must have an upper bound of at
@@ -107,8 +105,8 @@ Public Class FormDiagnostic
     Public Sub CursorManager(ByVal StatusCode As String, ByVal X As Single, ByVal Y As Single)
         Static CursorId As Integer = 0
         Dim DistXDrw As Single
-        Dim DistYDrw As Single
-        Dim ClosestChannel As Integer
+        Dim MinDistXDrw As Single
+        Dim i As Integer
         Static dbClosestChannel(2) As Integer, TotDbClosestChannel(2) As Integer
         Select Case StatusCode
             Case "UP_LEFT"
@@ -116,13 +114,13 @@ Public Class FormDiagnostic
                 ' wins. For Y = 1.05 with Ys 1.0 and 1.3, the distances are 0.05 and 0.25, so
                 ' channel 1 is chosen. If none is in range, SelectedChannel stays 0 and the combo
                 ' is unchanged.
-                DistYDrw = 0.2
+                MinDistXDrw = 0.2
                 SelectedChannel = 0
-                For ClosestChannel = 1 To myAntennaSystem.Channels.Count
-                    DistXDrw = Math.Abs(Y - myAntennaSystem.Channels(ClosestChannel - 1).Ys)
-                    If DistXDrw < DistYDrw Then
-                        DistYDrw = DistXDrw
-                        SelectedChannel = ClosestChannel
+                For i = 1 To myAntennaSystem.Channels.Count
+                    DistXDrw = Math.Abs(Y - myAntennaSystem.Channels(i - 1).Ys)
+                    If DistXDrw < MinDistXDrw Then
+                        MinDistXDrw = DistXDrw
+                        SelectedChannel = i
                     End If
                 Next
                 If SelectedChannel > 0 Then
@@ -142,10 +140,9 @@ Public Class FormDiagnostic
             If Not CommandResize.Enabled Then CommandResize.Enabled = True
             SweepView.View(IdChannel, Camp, YTimeCell, Sweep)
         End If
-        Dim Res As Integer = Status
 
         If Not CommandResize.Visible Then CommandResize.Visible = True
-        Return Res
+        Return Status
     End Function
 
 
@@ -210,8 +207,7 @@ Public Class FormDiagnostic
     End Sub
 
     Private Function ValidData() As Boolean
-        Dim Res As Boolean = True
-        Return Res
+        Return True
     End Function
 
     Private Sub FormDiagnostic_Disposed(sender As Object, e As System.EventArgs) Handles MyBase.Disposed
