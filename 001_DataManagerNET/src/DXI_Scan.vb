@@ -489,15 +489,15 @@ Friend Class DXI_Scan
     End Sub
     Public Function DataReLoad() As Boolean
         Dim DXI_In_SCan As New DXI_In
-        Dim TotalSweeps As Integer
+        Dim Clock As Integer
         Dim cont As Integer = 0
         Dim ID_ScanStart() As Long
-        Dim SweepsCode As Boolean
-        Dim NSweeps As Integer
-        Dim StartSweeps As Integer
+        Dim Interpolated As Boolean
+        Dim IdCh As Integer
+        Dim Wheel As Integer
         Dim Index As Long = 0
         Dim IndexBuffer As Long
-        Dim ingress_id As Integer
+        Dim I As Integer
 
         DataReLoad = True
         NoData = False
@@ -507,7 +507,7 @@ Friend Class DXI_Scan
         ' First pass only counts the sweeps to size ID_ScanStart. The reader is rewound before the
         ' second pass stores each start index.
         While Index >= 0
-            Index = DXI_In_SCan.GetSweepIndex(SweepsCode, NSweeps, TotalSweeps, StartSweeps)
+            Index = DXI_In_SCan.GetSweepIndex(Interpolated, IdCh, Clock, Wheel)
             cont = cont + 1
         End While
 
@@ -516,7 +516,7 @@ Friend Class DXI_Scan
         Index = 0
         DXI_In_SCan.ResetGetSweep()
         While Index >= 0
-            Index = DXI_In_SCan.GetSweepIndex(SweepsCode, NSweeps, TotalSweeps, StartSweeps)
+            Index = DXI_In_SCan.GetSweepIndex(Interpolated, IdCh, Clock, Wheel)
             If Index > 0 Then
                 cont = cont + 1
                 ID_ScanStart(cont) = Index
@@ -527,12 +527,12 @@ Friend Class DXI_Scan
         cont = Math.Min(cont, MaxSweep)
         ReDim MyLongJ2Buffer(MaxCamp)
         IndexBuffer = 0
-        For ingress_id = 1 To cont
+        For I = 1 To cont
             ' Sample counts come from MySweeps, not from the file. Sweeps are packed one after
             ' another from index 0.
-            Call DXI_In_SCan.GetData(ID_ScanStart(ingress_id), 1, MySweeps(ingress_id).NSamplers, IndexBuffer, MyLongJ2Buffer)
-            IndexBuffer = IndexBuffer + MySweeps(ingress_id).NSamplers
-        Next ingress_id
+            Call DXI_In_SCan.GetData(ID_ScanStart(I), 1, MySweeps(I).NSamplers, IndexBuffer, MyLongJ2Buffer)
+            IndexBuffer = IndexBuffer + MySweeps(I).NSamplers
+        Next I
         DXI_In_SCan.ResetData()
         DXI_In_SCan = Nothing
 
