@@ -262,18 +262,18 @@ Class DXI_Swath
     Private Function GetLayerMax(ByVal IdChannel As Integer, ByVal XMin As Single, ByVal CampX As Integer, ByVal IdSample1 As Integer, ByVal IdSample2 As Integer, ByRef IdOffset As Long, ByRef J2Buffer() As Short) As Integer
         Dim I As Integer
         Dim Err As Integer
-        Dim XMax As Integer
+        Dim IdSweep2 As Integer
         Dim Num As Long
 
         Num = IdOffset
         Err = 0
         I = (XMin - Me.XOffset(IdChannel)) / Me.XCell(IdChannel) + 1
-        XMax = I + CampX - 1
+        IdSweep2 = I + CampX - 1
         Do While I <= 0
             I += 1
             Num += 1
         Loop
-        If Not I > XMax Then Err = Me.GetLayerMax(IdChannel, I, XMax, IdSample1, IdSample2, Num, J2Buffer)
+        If Not I > IdSweep2 Then Err = Me.GetLayerMax(IdChannel, I, IdSweep2, IdSample1, IdSample2, Num, J2Buffer)
 
         Return Err
     End Function
@@ -322,7 +322,7 @@ Class DXI_Swath
         Dim CampX2 As Integer
         Dim CampDepth1 As Integer
         Dim CampDepth2 As Integer
-        Dim DepthCell As Single
+        Dim XCell2 As Single
         Dim Depth1() As Single
         Dim Depth2() As Single
         Dim IdSampleStart1 As Integer
@@ -353,18 +353,18 @@ Class DXI_Swath
 
         Me.GetBscan(IdChannel1, XStart1, XEnd1, DepthMin, DepthMax, CampX1, CampDepth1, Depth1, J2Buffer1)
         Me.GetBscan(IdChannel2, XStart2, XEnd2, DepthMin, DepthMax, CampX2, CampDepth2, Depth2, J2Buffer2)
-        ' The channel-1 X step, and (reusing DepthCell) the channel-2 X step. The finer of the
+        ' The channel-1 X step (XCell) and the channel-2 X step (XCell2). The finer of the
         ' two sets CampX over the overlap.
         XCell = (XEnd1 - XStart1) / CampX1
-        DepthCell = (XEnd2 - XStart2) / CampX2
+        XCell2 = (XEnd2 - XStart2) / CampX2
         XMin = Max(XStart1, XStart2)
         XMax = Min(XEnd1, XEnd2)
         ' When the two channels do not overlap, Depth, CampX and J2Buffer are left as the
         ' caller passed them.
         If XMax > XMin Then
             Offset1 = (XMin - XStart1) / XCell
-            Offset2 = (XMin - XStart2) / DepthCell
-            XCell = Min(XCell, DepthCell)
+            Offset2 = (XMin - XStart2) / XCell2
+            XCell = Min(XCell, XCell2)
             CampX = (XMax - XMin) / XCell
             CampDepth = CampDepth1
             ReDim Depth(CampDepth)
@@ -929,7 +929,7 @@ Class DXI_Swath
     Public Function GetSynthScan(ByRef IdMarker1 As Integer, ByRef IdMarker2 As Integer, ByRef CampX As Integer, ByRef CampY As Integer, ByRef J2Buffer() As Short) As Integer
         Dim X() As Single
         Dim Y() As Single
-        Static Cell As Single
+        Static XStart As Single
         Static XCont As Single
         Dim I As Integer
         Static MaxCoordinateIsFirst As Boolean = True
@@ -970,12 +970,12 @@ Class DXI_Swath
         CampY = MaxChannelCamp
         For I = 1 To Me.SystemConfig.ChannelsArray.Count
             ' Each array is reduced with SynthType 1 (maximum magnitude) over depths 0 to 10.
-            ' Cell receives that array's start X.
-            GetCscan(CScanArray(I).Polarization, CScanArray(I).Freq_MHz, 1, IdMarker1, IdMarker2, 0, 10, CScanArray(I).CampX, Cell, CScanArray(I).J2Buffer)
+            ' XStart receives that array's start X.
+            GetCscan(CScanArray(I).Polarization, CScanArray(I).Freq_MHz, 1, IdMarker1, IdMarker2, 0, 10, CScanArray(I).CampX, XStart, CScanArray(I).J2Buffer)
 
             ReDim CScanArray(I).X(CScanArray(I).CampX)
             For J = 1 To CScanArray(I).CampX
-                CScanArray(I).X(J) = Cell + (J - 1) * CScanArray(I).XCell
+                CScanArray(I).X(J) = XStart + (J - 1) * CScanArray(I).XCell
             Next
         Next
         ' The output uses the grid of the array with the most channels. Every other array
@@ -1006,7 +1006,7 @@ Class DXI_Swath
     Public Function GetTimeStamp(ByVal IdChannel As Integer, ByVal TCoord As Single) As Double
         Dim IdSweep As Integer
         Dim DeltaTimeStamp As Double
-        Dim DeltaTcoord As Single
+        Dim SweepTCoord As Single
 
         ' Interpolates linearly between neighbouring sweep times. Example: cell 0.1, offset 0,
         ' TCoord 0.53 gives sweep 6 at X 0.5. With times 10.0 and 10.2, the result is 10.0 +
@@ -1018,14 +1018,14 @@ Class DXI_Swath
             DeltaTimeStamp = Me.MyTimeStamp(IdChannel).TimeStamp(IdSweep + 1) - Me.MyTimeStamp(IdChannel).TimeStamp(IdSweep)
         End If
 
-        DeltaTcoord = (IdSweep - 1) * Me.XCell(IdChannel) + Me.XOffset(IdChannel)
+        SweepTCoord = (IdSweep - 1) * Me.XCell(IdChannel) + Me.XOffset(IdChannel)
         ' Returns 0 outside the recorded sweeps. At the last sweep the step is 0, so that
         ' sweep's own time is returned.
         If IdSweep < Me.MyTimeStamp(IdChannel).IdSweepMin Or IdSweep > Me.MyTimeStamp(IdChannel).IdSweepMax Then
             GetTimeStamp = 0
         Else
             GetTimeStamp = Me.MyTimeStamp(IdChannel).TimeStamp(IdSweep)
-            GetTimeStamp = GetTimeStamp + (DeltaTimeStamp * (TCoord - DeltaTcoord) / Me.XCell(IdChannel))
+            GetTimeStamp = GetTimeStamp + (DeltaTimeStamp * (TCoord - SweepTCoord) / Me.XCell(IdChannel))
         End If
 
     End Function
