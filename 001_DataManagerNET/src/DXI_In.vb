@@ -38,7 +38,7 @@ Public Class DXI_In
             Version = System.Text.Encoding.Default.GetString(HeaderBytes, 2, 2)
             Dim ss As String
             Dim ChNr As Int32
-            Dim ch As Integer
+            Dim nSteps As Integer
             Dim ProcessingRecordLenght As Integer
             Dim str As String
 
@@ -67,15 +67,15 @@ Public Class DXI_In
                         End If
                         i = 2 + i
                     Case "NP"     '"NP" Number of Processing Records   <--- FACOLTATIVO
-                        ch = BitConverter.ToInt16(HeaderBytes, i)
-                        If ch < 0 Then
+                        nSteps = BitConverter.ToInt16(HeaderBytes, i)
+                        If nSteps < 0 Then
                             fs.Close()
                             Throw New InvalidDataException("Invalid number of processing records in " & FileName)
                         End If
                         i = 2 + i
                 End Select
             Loop
-            ProcessingRecordLenght = nChannels * 14 + ch * 130 - 1
+            ProcessingRecordLenght = nChannels * 14 + nSteps * 130 - 1
             ProcessingSteps.Clear()
 
             ReDim HeaderBytes(ProcessingRecordLenght)
@@ -602,7 +602,7 @@ Public Class DXI_In
         Dim GPR_SYSTEM_Channel As GPRConfigurationNET.GPR_SYSTEM_Channel
         Dim Files As ReadOnlyCollection(Of String) 'File presenti nella cartella
         Dim ScanDxi As ScanFileInfo
-        Dim ClickScanDxi As ScanFileInfo
+        Dim NewScanDxi As ScanFileInfo
         If ReadingList Then
             'Aggiorna la lista
             If Path Is Nothing Then Return
@@ -611,9 +611,9 @@ Public Class DXI_In
             For i = 0 To Files.Count - 1
                 FileName = Files.Item(i).ToString
                 ReadHeader(FileName)
-                ClickScanDxi = New ScanFileInfo
-                ClickScanDxi.Init(Me)
-                Swaths.Add(ClickScanDxi)
+                NewScanDxi = New ScanFileInfo
+                NewScanDxi.Init(Me)
+                Swaths.Add(NewScanDxi)
             Next
             ReadingList = False
         End If
