@@ -150,7 +150,7 @@ Public Class DXI_Out
         Dim IdFile As Integer
         Dim iChannel As Integer
         Dim iProcSteps As Integer
-        Dim IsProcessed As String
+        Dim FilePrefix As String
 
         Dim iSample As Integer
 
@@ -168,9 +168,9 @@ Public Class DXI_Out
 
 
         If ProcessingSteps.Count = 0 Then
-            IsProcessed = "RAW_"
+            FilePrefix = "RAW_"
         Else
-            IsProcessed = "PRC_"
+            FilePrefix = "PRC_"
         End If
 
         IdFile = 1
@@ -178,11 +178,11 @@ Public Class DXI_Out
         ' Mid drops the leading 1 of 1000000 + IdFile, giving a six-digit zero-padded number such
         ' as 000001. Probing from 1 picks the lowest free number, so numbers freed by deleted
         ' files are reused.
-        FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
+        FileSourceName = ZonePath & "\" & FilePrefix & Mid(1000000 + IdFile, 2) & ".Scan"
 
         While My.Computer.FileSystem.FileExists(FileSourceName) = True
             IdFile = IdFile + 1
-            FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
+            FileSourceName = ZonePath & "\" & FilePrefix & Mid(1000000 + IdFile, 2) & ".Scan"
         End While
 
         ' The upper bound equals the last byte written: 282 fixed bytes (0 to 281), then 14 per
@@ -339,7 +339,7 @@ Public Class DXI_Out
         Dim IdFile As Integer
         Dim iChannel As Integer
         Dim iProcSteps As Integer
-        Dim IsProcessed As String
+        Dim FilePrefix As String
 
         Dim iSample As Integer
 
@@ -349,18 +349,18 @@ Public Class DXI_Out
 
 
         If ProcessingSteps.Count = 0 Then
-            IsProcessed = "RAW_"
+            FilePrefix = "RAW_"
         Else
-            IsProcessed = "PRC_"
+            FilePrefix = "PRC_"
         End If
 
         IdFile = 1
 
-        FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
+        FileSourceName = ZonePath & "\" & FilePrefix & Mid(1000000 + IdFile, 2) & ".Scan"
 
         While My.Computer.FileSystem.FileExists(FileSourceName) = True
             IdFile = IdFile + 1
-            FileSourceName = ZonePath & "\" & IsProcessed & Mid(1000000 + IdFile, 2) & ".Scan"
+            FileSourceName = ZonePath & "\" & FilePrefix & Mid(1000000 + IdFile, 2) & ".Scan"
         End While
 
 
