@@ -267,7 +267,7 @@ Public Class DXI_Out
             FileHeader(iSteps + 3) = PacketHeader(0)
             FileHeader(iSteps + 4) = PacketHeader(1)
 
-            PacketHeader = BitConverter.GetBytes(CInt(nSamplers(IdChannel(iChannel))))
+            PacketHeader = BitConverter.GetBytes(nSamplers(IdChannel(iChannel)))
             FileHeader(iSteps + 5) = PacketHeader(0)
             FileHeader(iSteps + 6) = PacketHeader(1)
 

@@ -145,7 +145,7 @@ Fine:
         Dim tmp As Integer
         Dim PAD_Str As String
         tmp = Math.Abs(tot)
-        If CInt(tmp) <= CInt(Len(txt)) Then
+        If tmp <= Len(txt) Then
             Pad = txt
         Else
             PAD_Str = New String(CChar(ch), tmp - Len(txt))
