@@ -29,7 +29,7 @@ Friend Class DXI_Scan
     Private Declare Sub ConvInt2ToReal Lib "GredDXIF6.DLL" (ByRef Camp As Integer, ByRef J2Buffer As Short, ByRef Value As Single)
     Private Declare Sub VMaxInt2 Lib "GredDXIF6.DLL" (ByRef j2Max As Short, ByRef camp As Integer, ByRef J2Buffer As Short)
     Public Sub Init(ByRef System_Config As GPRConfigurationNET.GPR_System_Configuration, ByVal MaxSamplersForSweep As Integer, ByVal Processing_Steps As Collection, ByVal Zone_Path As String, ByRef Swath As Swath, ByVal Id_Scan As Integer)
-        Dim I As Object
+        Dim I As Integer
         SystemConfig = System_Config
         nChannels = SystemConfig.Channels.Count
         ' Both arrays are indexed by channel Id, not by loop position, so every Id must lie in
