@@ -139,7 +139,7 @@ Friend Class DXI_Scan
         ' Filler written for each sweep before its value is read. Data type 4 uses 0 instead of
         ' 32000.
         Std_Val = 32000
-        If MyDataType = 4 Then Std_Val = 0
+        If MyDataType = DataTypes3.Typ_Detect Then Std_Val = 0
 
         ' Without data, only the offset advances, one slot per requested sweep, so the caller's
         ' layout stays aligned. The buffer itself is not written.
@@ -287,14 +287,14 @@ Friend Class DXI_Scan
         ' No file is written for application type 2. Raw data is written only while
         ' post-processing is off. Processed data is written only when exactly one of
         ' PostProcessingActive and WriteProcessedFilesDuringAcq is set.
-        If MyVar.ApplicationType = 2 Then
+        If MyVar.ApplicationType = OrfeusApp Then
             Exit Sub
         End If
 
         ' Sized from CurrentRec, which AddSweep kept in step with the bytes written below.
         ReDim Buffer(CurrentRec - 1)
         ProcessingSteps.Clear()
-        If MyDataType = 1 Then
+        If MyDataType = DataTypes3.Typ_Raw Then
             If (MyVar.PostProcessingActive) Then
                 Exit Sub
             Else
@@ -305,13 +305,13 @@ Friend Class DXI_Scan
                 Exit Sub
             Else
                 ProcCode = "PRC_"
-                If MyDataType > 1 Then
+                If MyDataType > DataTypes3.Typ_Raw Then
                     ProcessingSteps.Add("Standard Process")
                 End If
-                If MyDataType > 2 Then
+                If MyDataType > DataTypes3.Typ_Processed Then
                     ProcessingSteps.Add("Migration")
                 End If
-                If MyDataType > 3 Then
+                If MyDataType > DataTypes3.Typ_Migrated Then
                     ProcessingSteps.Add("Detection")
                 End If
             End If
