@@ -902,15 +902,13 @@ Class DXI_Swath
         ' Every scan is read, and the value kept is the one read from the highest-numbered
         ' scan.
         For I = 1 To Me.NScans
-            Me.MyScans(I).GetData(CInt(IdChannel), CInt(IdSweep), CInt(IdSample), CInt(IdSample), 0, J2Buffer)
+            Me.MyScans(I).GetData(IdChannel, IdSweep, IdSample, IdSample, 0, J2Buffer)
             GetValue = J2Buffer(1)
         Next
     End Function
 
     Public Function GetSynthScan(ByRef IdMarker1 As Integer, ByRef CampX As Integer, ByRef CampY As Integer, ByVal X() As Single, ByVal Y() As Single, ByRef J2Buffer() As Short) As Integer
-        Dim Err As Integer = 0
-
-        Return Err
+        Return 0
 
     End Function
 
