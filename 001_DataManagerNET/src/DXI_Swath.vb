@@ -83,7 +83,7 @@ Class DXI_Swath
         Me.IdSwath = Me.MySwath.IdSwath
         Me.NScans = 0
         ' Scans are one-based, and slots 1 to 512 are available.
-        ReDim Me.MyScans(512)
+        ReDim Me.MyScans(Max__Scans)
         If Me.DebugEnabled = True Then
             Me.FileNumber = FreeFile()
             FileOpen(Me.FileNumber, "Debug_" & Me.IdSwath & "_" & Me.MyDataType & ".txt", OpenMode.Output)
@@ -95,7 +95,7 @@ Class DXI_Swath
         Dim IdChan As Integer
 
         ' For type 4 data, the depth cell set in Init is kept.
-        If Me.MyDataType <> 4 Then
+        If Me.MyDataType <> DataTypes3.Typ_Detect Then
             For I = 0 To Me.SystemConfig.Channels.Count - 1
                 IdChan = Me.SystemConfig.Channels.Item(I).Id
                 Me.DepthCell(IdChan) = (Me.SystemConfig.Channels.Item(I).YTimeCell * MyVar.StandardPropVel) / 2
@@ -625,7 +625,7 @@ Class DXI_Swath
         ' Type 4 data is prefilled with 0 and takes DepthMax - DepthMin as a sample count
         ' starting at IdSample1. Other types are prefilled with 32767 and take DepthMax as an
         ' absolute depth.
-        If MyDataType = 4 Then
+        If MyDataType = DataTypes3.Typ_Detect Then
             For I = 1 To TotSample
                 J2Buffer(I) = 0
             Next
