@@ -29,7 +29,7 @@ Friend Class DXI_Scan
     Private Declare Sub ConvInt2ToReal Lib "GredDXIF6.DLL" (ByRef Camp As Integer, ByRef J2Buffer As Short, ByRef Value As Single)
     Private Declare Sub VMaxInt2 Lib "GredDXIF6.DLL" (ByRef j2Max As Short, ByRef camp As Integer, ByRef J2Buffer As Short)
     Public Sub Init(ByRef System_Config As GPRConfigurationNET.GPR_System_Configuration, ByVal MaxSamplersForSweep As Integer, ByVal Processing_Steps As Collection, ByVal Zone_Path As String, ByRef Swath As Swath, ByVal Id_Scan As Integer)
-        Dim I As Object
+        Dim I As Integer
         SystemConfig = System_Config
         nChannels = SystemConfig.Channels.Count
         ' Both arrays are indexed by channel Id, not by loop position, so every Id must lie in
@@ -139,7 +139,7 @@ Friend Class DXI_Scan
         ' Filler written for each sweep before its value is read. Data type 4 uses 0 instead of
         ' 32000.
         Std_Val = 32000
-        If MyDataType = 4 Then Std_Val = 0
+        If MyDataType = DataTypes3.Typ_Detect Then Std_Val = 0
 
         ' Without data, only the offset advances, one slot per requested sweep, so the caller's
         ' layout stays aligned. The buffer itself is not written.
@@ -287,14 +287,14 @@ Friend Class DXI_Scan
         ' No file is written for application type 2. Raw data is written only while
         ' post-processing is off. Processed data is written only when exactly one of
         ' PostProcessingActive and WriteProcessedFilesDuringAcq is set.
-        If MyVar.ApplicationType = 2 Then
+        If MyVar.ApplicationType = OrfeusApp Then
             Exit Sub
         End If
 
         ' Sized from CurrentRec, which AddSweep kept in step with the bytes written below.
         ReDim Buffer(CurrentRec - 1)
         ProcessingSteps.Clear()
-        If MyDataType = 1 Then
+        If MyDataType = DataTypes3.Typ_Raw Then
             If (MyVar.PostProcessingActive) Then
                 Exit Sub
             Else
@@ -305,13 +305,13 @@ Friend Class DXI_Scan
                 Exit Sub
             Else
                 ProcCode = "PRC_"
-                If MyDataType > 1 Then
+                If MyDataType > DataTypes3.Typ_Raw Then
                     ProcessingSteps.Add("Standard Process")
                 End If
-                If MyDataType > 2 Then
+                If MyDataType > DataTypes3.Typ_Processed Then
                     ProcessingSteps.Add("Migration")
                 End If
-                If MyDataType > 3 Then
+                If MyDataType > DataTypes3.Typ_Migrated Then
                     ProcessingSteps.Add("Detection")
                 End If
             End If
@@ -489,15 +489,15 @@ Friend Class DXI_Scan
     End Sub
     Public Function DataReLoad() As Boolean
         Dim DXI_In_SCan As New DXI_In
-        Dim TotalSweeps As Integer
+        Dim Clock As Integer
         Dim cont As Integer = 0
         Dim ID_ScanStart() As Long
-        Dim SweepsCode As Boolean
-        Dim NSweeps As Integer
-        Dim StartSweeps As Integer
+        Dim Interpolated As Boolean
+        Dim IdCh As Integer
+        Dim Wheel As Integer
         Dim Index As Long = 0
         Dim IndexBuffer As Long
-        Dim ingress_id As Integer
+        Dim I As Integer
 
         DataReLoad = True
         NoData = False
@@ -507,7 +507,7 @@ Friend Class DXI_Scan
         ' First pass only counts the sweeps to size ID_ScanStart. The reader is rewound before the
         ' second pass stores each start index.
         While Index >= 0
-            Index = DXI_In_SCan.GetSweepIndex(SweepsCode, NSweeps, TotalSweeps, StartSweeps)
+            Index = DXI_In_SCan.GetSweepIndex(Interpolated, IdCh, Clock, Wheel)
             cont = cont + 1
         End While
 
@@ -516,7 +516,7 @@ Friend Class DXI_Scan
         Index = 0
         DXI_In_SCan.ResetGetSweep()
         While Index >= 0
-            Index = DXI_In_SCan.GetSweepIndex(SweepsCode, NSweeps, TotalSweeps, StartSweeps)
+            Index = DXI_In_SCan.GetSweepIndex(Interpolated, IdCh, Clock, Wheel)
             If Index > 0 Then
                 cont = cont + 1
                 ID_ScanStart(cont) = Index
@@ -527,12 +527,12 @@ Friend Class DXI_Scan
         cont = Math.Min(cont, MaxSweep)
         ReDim MyLongJ2Buffer(MaxCamp)
         IndexBuffer = 0
-        For ingress_id = 1 To cont
+        For I = 1 To cont
             ' Sample counts come from MySweeps, not from the file. Sweeps are packed one after
             ' another from index 0.
-            Call DXI_In_SCan.GetData(ID_ScanStart(ingress_id), 1, MySweeps(ingress_id).NSamplers, IndexBuffer, MyLongJ2Buffer)
-            IndexBuffer = IndexBuffer + MySweeps(ingress_id).NSamplers
-        Next ingress_id
+            Call DXI_In_SCan.GetData(ID_ScanStart(I), 1, MySweeps(I).NSamplers, IndexBuffer, MyLongJ2Buffer)
+            IndexBuffer = IndexBuffer + MySweeps(I).NSamplers
+        Next I
         DXI_In_SCan.ResetData()
         DXI_In_SCan = Nothing
 
