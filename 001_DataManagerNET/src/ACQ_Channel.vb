@@ -793,7 +793,7 @@ Friend Class ACQ_Channel
         Static Camp As Integer = 0
         Static Threshold As Single = -1
         Static Threshold2 As Single = 0
-        Static Camp2 As Integer = 0
+        Static ErrorCode As Integer = 0
         Dim i As Integer
         Camp += 1
         Try
@@ -820,68 +820,68 @@ Friend Class ACQ_Channel
                 OldSweep.Process_FIR(ProcessSettings.FirYFreqMin, ProcessSettings.FirYFreqMax, True)
 
                 ' Assumes failure until a valid pulse is seen.
-                Camp2 = 10
-                Dim DetectionToLeft As Boolean = False
-                Dim DetectionToRight As Boolean = False
-                Dim TimeTohs As Boolean = False
-                Dim TimeTohs1 As Boolean = False
+                ErrorCode = 10
+                Dim StrongPositive As Boolean = False
+                Dim ModerateNegative As Boolean = False
+                Dim StrongNegative As Boolean = False
+                Dim ModeratePositive As Boolean = False
                 ' Only the first half of the samples is inspected.
                 For i = 1 To CampY / 2
                     If SelectedSweep.StndProcessedData(i) > Threshold Then
-                        DetectionToLeft = True
+                        StrongPositive = True
                     End If
                     If SelectedSweep.StndProcessedData(i) < -Threshold2 Then
-                        DetectionToRight = True
+                        ModerateNegative = True
                     End If
                     If SelectedSweep.StndProcessedData(i) < -Threshold Then
-                        TimeTohs = True
+                        StrongNegative = True
                     End If
                     If SelectedSweep.StndProcessedData(i) > Threshold2 Then
-                        TimeTohs1 = True
+                        ModeratePositive = True
                     End If
                 Next
                 ' VB's And binds tighter than Or. A strong positive with at least a moderate
                 ' negative, or the reverse, counts as a valid pulse.
-                If DetectionToLeft And DetectionToRight Or TimeTohs And TimeTohs1 Then
-                    Camp2 = 0
+                If StrongPositive And ModerateNegative Or StrongNegative And ModeratePositive Then
+                    ErrorCode = 0
                 End If
-                If Camp2 = UpdateRate Then
+                If ErrorCode = UpdateRate Then
 
-                    DetectionToLeft = False
-                    DetectionToRight = False
-                    TimeTohs = False
-                    TimeTohs1 = False
+                    StrongPositive = False
+                    ModerateNegative = False
+                    StrongNegative = False
+                    ModeratePositive = False
                     'Second Sweep
                     For i = 1 To CampY / 2
                         If OldSweep.StndProcessedData(i) > Threshold Then
-                            DetectionToLeft = True
+                            StrongPositive = True
                         End If
                         If OldSweep.StndProcessedData(i) < -Threshold2 Then
-                            DetectionToRight = True
+                            ModerateNegative = True
                         End If
                         If OldSweep.StndProcessedData(i) < -Threshold Then
-                            TimeTohs = True
+                            StrongNegative = True
                         End If
                         If OldSweep.StndProcessedData(i) > Threshold2 Then
-                            TimeTohs1 = True
+                            ModeratePositive = True
                         End If
                     Next
-                    If DetectionToLeft And DetectionToRight Or TimeTohs And TimeTohs1 Then
-                        Camp2 = 0
+                    If StrongPositive And ModerateNegative Or StrongNegative And ModeratePositive Then
+                        ErrorCode = 0
                     End If
                 End If
 
                 ' Identical time stamps across the loop mean the clock has stopped.
-                If ((Camp2 = 0) AndAlso (Math.Abs(Me.SelectedSweep.TimeStamp - Sweep.TimeStamp) < 0.00001)) Then
-                    Camp2 = 30
+                If ((ErrorCode = 0) AndAlso (Math.Abs(Me.SelectedSweep.TimeStamp - Sweep.TimeStamp) < 0.00001)) Then
+                    ErrorCode = 30
                 End If
                 ' An unchanged wheel counter across the loop means there has been no movement.
-                If ((Camp2 = 0) AndAlso (Math.Abs(Me.SelectedSweep.WheelCounter - Sweep.WheelCounter) < 1)) Then
-                    Camp2 = 40
+                If ((ErrorCode = 0) AndAlso (Math.Abs(Me.SelectedSweep.WheelCounter - Sweep.WheelCounter) < 1)) Then
+                    ErrorCode = 40
                 End If
             End If
 
-            DiagnosticTest = Camp2
+            DiagnosticTest = ErrorCode
         Catch
 
             DiagnosticTest = UpdateRate
