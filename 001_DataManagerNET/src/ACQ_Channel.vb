@@ -89,8 +89,7 @@ Friend Class ACQ_Channel
     Private MyTrajectoryManager As TrajectoryManager
     Private CampStc2 As Integer = 0
     ''' <summary>
-    ''' Sweeps between updates of the running calibration, the ClearX background and STC2. It is
-    ''' also the diagnostic failure code.
+    ''' Sweeps between updates of the running calibration, the ClearX background and STC2.
     ''' </summary>
     Private Const UpdateRate As Integer = 10
     Private MeanSweep() As Single
@@ -820,7 +819,7 @@ Friend Class ACQ_Channel
                 OldSweep.Process_FIR(ProcessSettings.FirYFreqMin, ProcessSettings.FirYFreqMax, True)
 
                 ' Assumes failure until a valid pulse is seen.
-                ErrorCode = 10
+                ErrorCode = MyVar.Error_Data
                 Dim StrongPositive As Boolean = False
                 Dim ModerateNegative As Boolean = False
                 Dim StrongNegative As Boolean = False
@@ -843,9 +842,9 @@ Friend Class ACQ_Channel
                 ' VB's And binds tighter than Or. A strong positive with at least a moderate
                 ' negative, or the reverse, counts as a valid pulse.
                 If StrongPositive And ModerateNegative Or StrongNegative And ModeratePositive Then
-                    ErrorCode = 0
+                    ErrorCode = MyVar.NO_Error
                 End If
-                If ErrorCode = UpdateRate Then
+                If ErrorCode = MyVar.Error_Data Then
 
                     StrongPositive = False
                     ModerateNegative = False
@@ -867,24 +866,24 @@ Friend Class ACQ_Channel
                         End If
                     Next
                     If StrongPositive And ModerateNegative Or StrongNegative And ModeratePositive Then
-                        ErrorCode = 0
+                        ErrorCode = MyVar.NO_Error
                     End If
                 End If
 
                 ' Identical time stamps across the loop mean the clock has stopped.
-                If ((ErrorCode = 0) AndAlso (Math.Abs(Me.SelectedSweep.TimeStamp - Sweep.TimeStamp) < 0.00001)) Then
-                    ErrorCode = 30
+                If ((ErrorCode = MyVar.NO_Error) AndAlso (Math.Abs(Me.SelectedSweep.TimeStamp - Sweep.TimeStamp) < 0.00001)) Then
+                    ErrorCode = MyVar.Error_TimeStamp
                 End If
                 ' An unchanged wheel counter across the loop means there has been no movement.
-                If ((ErrorCode = 0) AndAlso (Math.Abs(Me.SelectedSweep.WheelCounter - Sweep.WheelCounter) < 1)) Then
-                    ErrorCode = 40
+                If ((ErrorCode = MyVar.NO_Error) AndAlso (Math.Abs(Me.SelectedSweep.WheelCounter - Sweep.WheelCounter) < 1)) Then
+                    ErrorCode = MyVar.Error_WheelCounter
                 End If
             End If
 
             DiagnosticTest = ErrorCode
         Catch
 
-            DiagnosticTest = UpdateRate
+            DiagnosticTest = MyVar.Error_Data
         End Try
         ' Nothing in this class except Init sets Valid back to True. GetData and GetLayer then
         ' return -1.
@@ -1004,8 +1003,8 @@ Friend Class ACQ_Channel
                         ' sweep count.
                         If Not (EnabledProcessing) And (CampCalibration < 1) Then
                             MyScan.MySwath.StoreSweep(MyVar.DataType_ProcessedData, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
-                            MyScan.MySwath.StoreSweep(3, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
-                            MyScan.MySwath.StoreSweep(4, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
+                            MyScan.MySwath.StoreSweep(MyVar.DataType_MigrateData, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
+                            MyScan.MySwath.StoreSweep(MyVar.DetectionData, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
                             LoadAsNewSweep = True
                         End If
                     End If
