@@ -427,7 +427,7 @@ Friend Class ACQ_ChArray
     End Function
 
     Sub MigrationT(ByVal Enabled As Boolean)
-        Dim StartingNameBScans As Integer
+        Dim StartingIndex As Integer
         Dim i As Integer
         Dim k As Integer
         Dim Value As Single = 1
@@ -440,9 +440,9 @@ Friend Class ACQ_ChArray
             For k = 1 To NBscans
                 ' Mat holds each channel's sweep as a block of CampY samples, channel k starting
                 ' at (k - 1) * CampY.
-                StartingNameBScans = (k - 1) * CampY
+                StartingIndex = (k - 1) * CampY
                 If BScans(k).Valid Then
-                    MySweeps(k).Data_GetArray(3, StartingNameBScans, Mat)
+                    MySweeps(k).Data_GetArray(3, StartingIndex, Mat)
                 End If
             Next
             For k = 1 To NBscans
@@ -482,7 +482,7 @@ Friend Class ACQ_ChArray
         Dim Coeff As Single
         Dim ForcedCoeff As Single
         Dim StepYoffset As Single
-        Dim StartingNameBScans As Integer
+        Dim StartingIndex As Integer
         Dim i As Integer
         Dim j As Integer
 
@@ -550,7 +550,7 @@ Friend Class ACQ_ChArray
             IdSmplToErase_stc = BScans(1).ProcessSettings.MaxDepth / BScans(1).YCell - 20
         End If
         If Enabled Then
-            Dim StartingNameBScans2 As Integer
+            Dim StartingIndex2 As Integer
             Dim IdSample1 As Integer
             If IdSweep_stc = 0 Then
                 For i = 1 To CampY
@@ -597,7 +597,7 @@ Friend Class ACQ_ChArray
     Private Sub DetectionPhaseHH()
         Static CampForLayer As Integer
         Static ThresholdHH(32) As Single
-        Static LayerDepth(32) As Single
+        Static ThresholdFactor(32) As Single
         Dim MySweep As ACQ_Sweep
         Dim i As Integer
         Dim k As Integer
@@ -612,7 +612,7 @@ Friend Class ACQ_ChArray
             CampForLayer = BScans(1).ProcessSettings.MaxDepth / MyVar.NumLayersForDetection(BScans(1).IdChannel) / BScans(1).YCell
 
             For i = 1 To MyVar.NumLayersForDetection(BScans(1).IdChannel)
-                LayerDepth(i) = 10 ^ (BScans(1).ProcessSettings.DetectionThreshold_dB / 10)  'valore da settare come costante di inizializzazione
+                ThresholdFactor(i) = 10 ^ (BScans(1).ProcessSettings.DetectionThreshold_dB / 10)  'valore da settare come costante di inizializzazione
             Next
         End If
         If CurrentX > 6 Then
@@ -640,7 +640,7 @@ Friend Class ACQ_ChArray
             Next
 
             For NumCampionatura = 1 To MyVar.NumLayersForDetection(BScans(1).IdChannel)
-                ThresholdHH(NumCampionatura) = ThresholdHH(NumCampionatura) / LastX * LayerDepth(NumCampionatura)
+                ThresholdHH(NumCampionatura) = ThresholdHH(NumCampionatura) / LastX * ThresholdFactor(NumCampionatura)
             Next
 
             XToCheck = CurrentX - 3
