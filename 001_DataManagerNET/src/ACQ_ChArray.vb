@@ -292,7 +292,7 @@ Friend Class ACQ_ChArray
                                 BScans(j).GetMySweepAtX(CurrentX - i * BScans(j).XCell, MySweep)
 
                                 If Not (MySweep Is Nothing) Then
-                                    MySweep.StoreData(3, MyScan.MySwath)
+                                    MySweep.StoreData(MyVar.DataType_MigrateData, MyScan.MySwath)
                                 End If
                             Next
                         End If
@@ -302,7 +302,7 @@ Friend Class ACQ_ChArray
 
                 For i = 1 To NBscans
 
-                    MySweeps(i).StoreData(3, MyScan.MySwath)
+                    MySweeps(i).StoreData(MyVar.DataType_MigrateData, MyScan.MySwath)
 
                     ' Timestamps come only from the channel at MinX.
                     If i = IdChMinX Then
@@ -442,7 +442,7 @@ Friend Class ACQ_ChArray
                 ' at (k - 1) * CampY.
                 StartingIndex = (k - 1) * CampY
                 If BScans(k).Valid Then
-                    MySweeps(k).Data_GetArray(3, StartingIndex, Mat)
+                    MySweeps(k).Data_GetArray(MyVar.DataType_MigrateData, StartingIndex, Mat)
                 End If
             Next
             For k = 1 To NBscans
@@ -521,13 +521,13 @@ Friend Class ACQ_ChArray
                 Next
                 For i = 1 To NBscans
                     If BScans(i).Valid Then
-                        MySweeps(i).Data_GetAverageArray(3, i, MeanValue)
+                        MySweeps(i).Data_GetAverageArray(MyVar.DataType_MigrateData, i, MeanValue)
                     End If
                 Next
             End If
             For j = 1 To NBscans
                 If BScans(j).Valid Then
-                    MySweeps(j).Process_BackGroundRemoval(3, MeanValue, True)
+                    MySweeps(j).Process_BackGroundRemoval(MyVar.DataType_MigrateData, MeanValue, True)
                 End If
             Next
             ' IdSweep goes back to 0 at the end of every call, so the mean background is rebuilt
@@ -559,7 +559,7 @@ Friend Class ACQ_ChArray
                 Next
                 For i = 1 To NBscans
                     If BScans(i).Valid Then
-                        MySweeps(i).Data_GetArray(3, 0, Value)
+                        MySweeps(i).Data_GetArray(MyVar.DataType_MigrateData, 0, Value)
                         MeanPowerArray(i, CampY, Value(1), MeanPower(1))
                     End If
                 Next
@@ -573,7 +573,7 @@ Friend Class ACQ_ChArray
             End If
             For i = 1 To NBscans
                 If BScans(i).Valid Then
-                    MySweeps(i).Process_DynamicCompensation(3, STC, True)
+                    MySweeps(i).Process_DynamicCompensation(MyVar.DataType_MigrateData, STC, True)
                 End If
             Next
             ' As in ClearT, the counter returns to 0 on every call, so MeanPower and STC are
@@ -651,7 +651,7 @@ Friend Class ACQ_ChArray
                     MySweep.DetectionLayer(NumCampionatura) = MySweep.MaxForLayer(NumCampionatura)
                 Next
                 ApplyThreshold(MyVar.NumLayersForDetection(BScans(i).IdChannel), ThresholdHH(1), MySweep.DetectionLayer(1))
-                MySweep.StoreData(4, MyScan.MySwath)
+                MySweep.StoreData(MyVar.DetectionData, MyScan.MySwath)
             Next
         End If
     End Sub
@@ -711,7 +711,7 @@ Friend Class ACQ_ChArray
                     Next
                     FlagThreshold = True
                 End If
-                MySweeps(i).StoreData(4, MyScan.MySwath)
+                MySweeps(i).StoreData(MyVar.DetectionData, MyScan.MySwath)
             Else
                 MySweeps(i).SamplesForLayer = CampForLayer
                 For j = 1 To MyVar.NumLayersForDetection(BScans(1).IdChannel)
@@ -719,7 +719,7 @@ Friend Class ACQ_ChArray
                 Next
 
                 ApplyThreshold(MyVar.NumLayersForDetection(BScans(1).IdChannel), Threshold(1), MySweeps(i).DetectionLayer(1))
-                MySweeps(i).StoreData(4, MyScan.MySwath)
+                MySweeps(i).StoreData(MyVar.DetectionData, MyScan.MySwath)
 
             End If
 
