@@ -377,12 +377,12 @@ Friend Class ACQ_Scan
         AddChannel = 0
     End Function
     ''' <summary>
-    ''' Finds or creates the array for this channel's frequency and polarization. Enabled is 0 for
+    ''' Finds or creates the array for this channel's frequency and polarization. AddCode is 0 for
     ''' the channel that creates an array and 1 for later ones. A channel with Valid False can still
     ''' create an array and become its first channel, but it is not added to it.
     ''' </summary>
     Private Sub TestAntennaArray(ByVal Bscan As ACQ_Channel, ByVal SystemConfiguration As GPRConfigurationNET.GPR_System_Configuration)
-        Dim Enabled As Integer ' 0 disabled  1 Enabled
+        Dim AddCode As Integer ' 0 new array  1 added to it
         Dim FoundArray As Integer
 
         Dim ic As Integer
@@ -395,9 +395,9 @@ Friend Class ACQ_Scan
                 End If
             Next ic
 
-            Enabled = 1
+            AddCode = 1
             If FoundArray = 0 Then
-                Enabled = 0
+                AddCode = 0
                 NArrays = NArrays + 1
                 AntennasArrays(NArrays) = New ACQ_ChArray
                 AntennasArrays(NArrays).Init(Me)
@@ -419,7 +419,7 @@ Friend Class ACQ_Scan
                 IdFirstChannel(FoundArray) = Bscan.IdChannel
             End If
             If Bscan.Valid Then
-                AntennasArrays(FoundArray).AddBScan(Enabled, Bscan)
+                AntennasArrays(FoundArray).AddBScan(AddCode, Bscan)
             End If
 
     End Sub
