@@ -347,7 +347,7 @@ Friend Class ACQ_Scan
 
         ' Stored at the channel Id, not at the loop index.
         BScans(IdChannel) = New ACQ_Channel
-        BScans(IdChannel).MaxCountForWheelStep = 65536 ' conteggio massimo
+        BScans(IdChannel).MaxCountForWheelStep = MaxCountForWheelStep ' conteggio massimo
         BScans(IdChannel).WheelStep = Encoder.WheelStep
         BScans(IdChannel).IdDAD = IdDAD
         BScans(IdChannel).IdChannel = IdChannel
