@@ -186,16 +186,16 @@ Friend Class ACQ_BlackBox_Scan
     End Function
 
     Public Sub ACQ_Initialize()
-        Dim I0 As Single, I1 As Single, I2 As Single, I3 As Single, I4 As Single
+        Dim FreqMin As Single, FreqMax As Single, HRef As Single, LoboDT As Single, LoboCT As Single
         Dim i As Integer, j As Integer
         Dim ret As Integer
 
-        I0 = MySystemConfig.Antennas(0).MyTx(0).Freq_MHz * 1000000
-        I1 = MySystemConfig.Antennas(0).MyTx(0).Freq_MHz * 1000000
+        FreqMin = MySystemConfig.Antennas(0).MyTx(0).Freq_MHz * 1000000
+        FreqMax = MySystemConfig.Antennas(0).MyTx(0).Freq_MHz * 1000000
 
-        I2 = MySystemConfig.Antennas(0).Zs '1  'in metri
-        I3 = 50 'uso il valore di default 50.0
-        I4 = 50 'uso il valore di default 50.0
+        HRef = MySystemConfig.Antennas(0).Zs '1  'in metri
+        LoboDT = 50 'uso il valore di default 50.0
+        LoboCT = 50 'uso il valore di default 50.0
         ' The flag lives outside this instance, so sky calibration runs once no matter how many
         ' scans start.
         If Not SkyCalibrationDone Then
@@ -203,8 +203,8 @@ Friend Class ACQ_BlackBox_Scan
             SkyCalibrationDone = True
         End If
 
-        I0 = CSng(ACQ_StoreModule.ProcessSettingCollection(1).FirYFreqMin)
-        I1 = CSng(ACQ_StoreModule.ProcessSettingCollection(1).FirYFreqMax)
+        FreqMin = CSng(ACQ_StoreModule.ProcessSettingCollection(1).FirYFreqMin)
+        FreqMax = CSng(ACQ_StoreModule.ProcessSettingCollection(1).FirYFreqMax)
 
         NChannels = MySystemConfig.Channels.Count
         CrossCell = 10000
@@ -217,7 +217,7 @@ Friend Class ACQ_BlackBox_Scan
         ' Relative permittivity is (c / v)^2. For v = 1e8 m/s this gives 9, the same as the
         ' field's start value.
         eps = (300000000 / MyVar.StandardPropVel) ^ 2
-        ret = GPR_Init(NChannels, CampYRaw, XCell, CrossCell, YTimeCell, eps, I0, I1, I2, I3, I4) 'inizializza libreria in processo
+        ret = GPR_Init(NChannels, CampYRaw, XCell, CrossCell, YTimeCell, eps, FreqMin, FreqMax, HRef, LoboDT, LoboCT) 'inizializza libreria in processo
 
         CampYProcessed = CampYRaw
         ret = GPR_GetInit(NChannels, CampYProcessed, CrossCell, sampl_Z_DET, XDelayProcess)     'legge i parametri processati
