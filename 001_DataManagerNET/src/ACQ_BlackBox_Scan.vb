@@ -180,9 +180,7 @@ Friend Class ACQ_BlackBox_Scan
 
 
     Public Function ACQ_Start() As Integer
-        Dim ret As Integer = 0
-
-        Return ret
+        Return 0
     End Function
 
     Public Sub ACQ_Initialize()
