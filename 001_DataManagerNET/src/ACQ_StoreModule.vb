@@ -28,7 +28,7 @@ Module ACQ_StoreModule
         Dim NBuffers As Integer
         Dim ic As Integer
         Dim FoundIndex As Integer
-        Dim Myobject As CalibrationBuffer
+        Dim MyBuffer As CalibrationBuffer
 
         FoundIndex = 0
         NBuffers = CalibrationBUffers.Count
@@ -40,14 +40,14 @@ Module ACQ_StoreModule
         Next ic
 
         If FoundIndex = 0 Then
-            Myobject = New CalibrationBuffer
-            Myobject.IdChannel = IdChannel
-            CalibrationBUffers.Add(Myobject)
+            MyBuffer = New CalibrationBuffer
+            MyBuffer.IdChannel = IdChannel
+            CalibrationBUffers.Add(MyBuffer)
         Else
-            Myobject = CalibrationBUffers.Item(FoundIndex)
+            MyBuffer = CalibrationBUffers.Item(FoundIndex)
         End If
 
-        Myobject.SetValues(TSoilSample, IndexYOffset, Camp, MeanValue, MeanPower, STC, MeanPower2, STC2)
+        MyBuffer.SetValues(TSoilSample, IndexYOffset, Camp, MeanValue, MeanPower, STC, MeanPower2, STC2)
 
     End Sub
     ''' <summary>
@@ -58,7 +58,7 @@ Module ACQ_StoreModule
         Dim NBuffers As Integer
         Dim ic As Integer
         Dim FoundIndex As Integer
-        Dim Myobject As CalibrationBuffer
+        Dim MyBuffer As CalibrationBuffer
 
         FoundIndex = 0
         NBuffers = CalibrationBUffers.Count
