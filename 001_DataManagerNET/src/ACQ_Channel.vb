@@ -89,8 +89,7 @@ Friend Class ACQ_Channel
     Private MyTrajectoryManager As TrajectoryManager
     Private CampStc2 As Integer = 0
     ''' <summary>
-    ''' Sweeps between updates of the running calibration, the ClearX background and STC2. It is
-    ''' also the diagnostic failure code.
+    ''' Sweeps between updates of the running calibration, the ClearX background and STC2.
     ''' </summary>
     Private Const UpdateRate As Integer = 10
     Private MeanSweep() As Single
@@ -576,7 +575,7 @@ Friend Class ACQ_Channel
                 MySweeps(IdSweep).Process_DynamicCompensation(MyVar.DataType_ProcessedData, STC, True)
             Next
         ElseIf UCase(Mid(Command, 1, 12)) = "MIGRATION_TD" Then
-            ComputeMask(CInt(256), 1, CampY, CSng(0), MyVar.StandardPropVel, CSng(0.01), YCell, YTimeCell, CSng(0), CSng(0), CSng(0), CSng(0))
+            ComputeMask(256, 1, CampY, CSng(0), MyVar.StandardPropVel, CSng(0.01), YCell, YTimeCell, CSng(0), CSng(0), CSng(0), CSng(0))
 
             For IdSweep = 1 To CampX
                 ComputeMigration2D(True, IdSweep)
@@ -793,7 +792,7 @@ Friend Class ACQ_Channel
         Static Camp As Integer = 0
         Static Threshold As Single = -1
         Static Threshold2 As Single = 0
-        Static Camp2 As Integer = 0
+        Static ErrorCode As Integer = 0
         Dim i As Integer
         Camp += 1
         Try
@@ -820,71 +819,71 @@ Friend Class ACQ_Channel
                 OldSweep.Process_FIR(ProcessSettings.FirYFreqMin, ProcessSettings.FirYFreqMax, True)
 
                 ' Assumes failure until a valid pulse is seen.
-                Camp2 = 10
-                Dim DetectionToLeft As Boolean = False
-                Dim DetectionToRight As Boolean = False
-                Dim TimeTohs As Boolean = False
-                Dim TimeTohs1 As Boolean = False
+                ErrorCode = MyVar.Error_Data
+                Dim StrongPositive As Boolean = False
+                Dim ModerateNegative As Boolean = False
+                Dim StrongNegative As Boolean = False
+                Dim ModeratePositive As Boolean = False
                 ' Only the first half of the samples is inspected.
                 For i = 1 To CampY / 2
                     If SelectedSweep.StndProcessedData(i) > Threshold Then
-                        DetectionToLeft = True
+                        StrongPositive = True
                     End If
                     If SelectedSweep.StndProcessedData(i) < -Threshold2 Then
-                        DetectionToRight = True
+                        ModerateNegative = True
                     End If
                     If SelectedSweep.StndProcessedData(i) < -Threshold Then
-                        TimeTohs = True
+                        StrongNegative = True
                     End If
                     If SelectedSweep.StndProcessedData(i) > Threshold2 Then
-                        TimeTohs1 = True
+                        ModeratePositive = True
                     End If
                 Next
                 ' VB's And binds tighter than Or. A strong positive with at least a moderate
                 ' negative, or the reverse, counts as a valid pulse.
-                If DetectionToLeft And DetectionToRight Or TimeTohs And TimeTohs1 Then
-                    Camp2 = 0
+                If StrongPositive And ModerateNegative Or StrongNegative And ModeratePositive Then
+                    ErrorCode = MyVar.NO_Error
                 End If
-                If Camp2 = UpdateRate Then
+                If ErrorCode = MyVar.Error_Data Then
 
-                    DetectionToLeft = False
-                    DetectionToRight = False
-                    TimeTohs = False
-                    TimeTohs1 = False
+                    StrongPositive = False
+                    ModerateNegative = False
+                    StrongNegative = False
+                    ModeratePositive = False
                     'Second Sweep
                     For i = 1 To CampY / 2
                         If OldSweep.StndProcessedData(i) > Threshold Then
-                            DetectionToLeft = True
+                            StrongPositive = True
                         End If
                         If OldSweep.StndProcessedData(i) < -Threshold2 Then
-                            DetectionToRight = True
+                            ModerateNegative = True
                         End If
                         If OldSweep.StndProcessedData(i) < -Threshold Then
-                            TimeTohs = True
+                            StrongNegative = True
                         End If
                         If OldSweep.StndProcessedData(i) > Threshold2 Then
-                            TimeTohs1 = True
+                            ModeratePositive = True
                         End If
                     Next
-                    If DetectionToLeft And DetectionToRight Or TimeTohs And TimeTohs1 Then
-                        Camp2 = 0
+                    If StrongPositive And ModerateNegative Or StrongNegative And ModeratePositive Then
+                        ErrorCode = MyVar.NO_Error
                     End If
                 End If
 
                 ' Identical time stamps across the loop mean the clock has stopped.
-                If ((Camp2 = 0) AndAlso (Math.Abs(Me.SelectedSweep.TimeStamp - Sweep.TimeStamp) < 0.00001)) Then
-                    Camp2 = 30
+                If ((ErrorCode = MyVar.NO_Error) AndAlso (Math.Abs(Me.SelectedSweep.TimeStamp - Sweep.TimeStamp) < 0.00001)) Then
+                    ErrorCode = MyVar.Error_TimeStamp
                 End If
                 ' An unchanged wheel counter across the loop means there has been no movement.
-                If ((Camp2 = 0) AndAlso (Math.Abs(Me.SelectedSweep.WheelCounter - Sweep.WheelCounter) < 1)) Then
-                    Camp2 = 40
+                If ((ErrorCode = MyVar.NO_Error) AndAlso (Math.Abs(Me.SelectedSweep.WheelCounter - Sweep.WheelCounter) < 1)) Then
+                    ErrorCode = MyVar.Error_WheelCounter
                 End If
             End If
 
-            DiagnosticTest = Camp2
+            DiagnosticTest = ErrorCode
         Catch
 
-            DiagnosticTest = UpdateRate
+            DiagnosticTest = MyVar.Error_Data
         End Try
         ' Nothing in this class except Init sets Valid back to True. GetData and GetLayer then
         ' return -1.
@@ -1004,8 +1003,8 @@ Friend Class ACQ_Channel
                         ' sweep count.
                         If Not (EnabledProcessing) And (CampCalibration < 1) Then
                             MyScan.MySwath.StoreSweep(MyVar.DataType_ProcessedData, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
-                            MyScan.MySwath.StoreSweep(3, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
-                            MyScan.MySwath.StoreSweep(4, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
+                            MyScan.MySwath.StoreSweep(MyVar.DataType_MigrateData, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
+                            MyScan.MySwath.StoreSweep(MyVar.DetectionData, IdChannel, CurrentCode, ClockCounter, WheelStepCounterRaw, SelectedSweep.X, J0Buffer)
                             LoadAsNewSweep = True
                         End If
                     End If
