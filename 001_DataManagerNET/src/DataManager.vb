@@ -260,12 +260,12 @@ Public Class DataManager
         Dim mSystemChannel As GPRConfigurationNET.GPR_SYSTEM_Channel
         Dim mSystemChannelArray As GPRConfigurationNET.GPR_SYSTEM_ChannelArray
 
-        Dim mIdArray As Int32 = Me.GetIdArray(IdArray)
-        Dim mXMaxTmp As Integer
+        Dim mArrayIndex As Int32 = Me.GetArrayIndex(IdArray)
+        Dim mCampXTmp As Integer
         Dim mXMinTmp As Single
         Dim mXMax As Single
 
-        mSystemChannelArray = CType(MySystemConfig.ChannelsArray(mIdArray), GPRConfigurationNET.GPR_SYSTEM_ChannelArray)
+        mSystemChannelArray = CType(MySystemConfig.ChannelsArray(mArrayIndex), GPRConfigurationNET.GPR_SYSTEM_ChannelArray)
 
         XMin = -1000000.0F
         mXMax = 1000000.0F
@@ -274,10 +274,10 @@ Public Class DataManager
 
             mSystemChannel = CType(mSystemChannelArray.Channels(mIdChannel), GPRConfigurationNET.GPR_SYSTEM_Channel)
 
-            Me.GetBscanInfo(mSystemChannel.Id, DataType, mXMaxTmp, mXMinTmp, XCell, CampDepth, DepthMin, DepthCell)
+            Me.GetBscanInfo(mSystemChannel.Id, DataType, mCampXTmp, mXMinTmp, XCell, CampDepth, DepthMin, DepthCell)
 
             XMin = Math.Max(XMin, mXMinTmp)
-            mXMax = Math.Min(mXMax, mXMinTmp + ((mXMaxTmp - 1) * XCell))
+            mXMax = Math.Min(mXMax, mXMinTmp + ((mCampXTmp - 1) * XCell))
 
         Next
 
@@ -296,7 +296,7 @@ Public Class DataManager
 
         If SelectedSwathIndex = 0 And StatusAcq = True Then
 
-            Dim idx As Int32 = Me.GetIdArray(IdArray)
+            Dim idx As Int32 = Me.GetArrayIndex(IdArray)
 
             If Not (Swath Is Nothing) Then
                 mRetVal = 0
@@ -337,7 +337,7 @@ Public Class DataManager
 
         Dim miSweep As Integer = 0
 
-        Dim Neguide As Integer = 0
+        Dim mRetVal As Integer = 0
 
         Dim idChannel As Integer
         Dim nChannels As Int32 = 0
@@ -358,14 +358,14 @@ Public Class DataManager
 
         Next
 
-        Neguide = 0
+        mRetVal = 0
 
         If SelectedSwathIndex = 0 Then
             If StatusAcq = True Then
                 ' Fixed request: synth type 1, data type 4, depth 0 to 2.0.
                 IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, 1, 4, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
                 If IdMarker = 0 Then
-                    Neguide = IdMarker2
+                    mRetVal = IdMarker2
                 End If
             End If
         Else
@@ -376,10 +376,10 @@ Public Class DataManager
 
             For I As Integer = 0 To MySystemConfig.ChannelsArray.Count - 1
                 Dim TempJ2 As Int16()
-                Dim IdChannel2 As Int32
+                Dim IdArray2 As Int32
                 If I <> idx Then
                     Dim tempCampX As Int32
-                    IdChannel2 = MySystemConfig.ChannelsArray(I).Id
+                    IdArray2 = MySystemConfig.ChannelsArray(I).Id
                     Dim mytempYsarray(MySystemConfig.ChannelsArray(I).Channels.Count) As Single
 
                     ReDim TempJ2(1)
@@ -395,7 +395,7 @@ Public Class DataManager
 
                         End If
                     Else
-                        ReviewModule.GetCscan(IdChannel2, 4, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
+                        ReviewModule.GetCscan(IdArray2, 4, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
                     End If
 
 
@@ -409,7 +409,7 @@ Public Class DataManager
 
         End If
 
-        Return Neguide
+        Return mRetVal
 
     End Function
 
@@ -423,7 +423,7 @@ Public Class DataManager
             If StatusAcq Then
 
                 mRetVal = 0
-                Dim idx As Integer = Me.GetIdArray(IdArray)
+                Dim idx As Integer = Me.GetArrayIndex(IdArray)
                 If idx <> -1 Then
                     mRetVal = Swath.GetCscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, SynthType, DataType, IdMarker1, IdMarker2, DepthMin, DepthMax, Camp_X, Value)
                 End If
@@ -468,7 +468,7 @@ Public Class DataManager
         If SelectedSwathIndex = 0 Then
 
             If StatusAcq Then
-                Dim idx As Integer = Me.GetIdArray(IdArray)
+                Dim idx As Integer = Me.GetArrayIndex(IdArray)
 
                 If idx <> -1 Then
                     Swath.GetTscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, DataType, X, DepthMin, DepthMax, CampX, CampDepth, Depth, Value)
@@ -1024,7 +1024,7 @@ Public Class DataManager
     Public Function GetCursorX(ByVal IdArray As Integer) As Single
         Dim mRetVal As Single
 
-        Dim IndexOfTheArray As Integer = Me.GetIdArray(IdArray)
+        Dim IndexOfTheArray As Integer = Me.GetArrayIndex(IdArray)
 
         mRetVal = 0.0
 
@@ -1168,11 +1168,11 @@ Public Class DataManager
 
     ' E) GESTIONE DELL'IMAGEBOX 
     '***************************************
-    Private Function GetIdArray(ByVal IdArray As Integer) As Integer
+    Private Function GetArrayIndex(ByVal IdArray As Integer) As Integer
 
         Dim I As Integer
 
-        GetIdArray = -1
+        GetArrayIndex = -1
 
         If Not (MySystemConfig Is Nothing) Then
 
@@ -1180,7 +1180,7 @@ Public Class DataManager
 
                 For I = 0 To MySystemConfig.ChannelsArray.Count - 1
                     If MySystemConfig.ChannelsArray(I).Id = IdArray Then
-                        GetIdArray = I
+                        GetArrayIndex = I
                     End If
                 Next
             End If
@@ -1405,7 +1405,7 @@ Public Class DataManager
         Dim CurrentRec As Long
         Dim NData As Integer
         Dim NewVersion As Boolean
-        Dim IdSweep As Integer
+        Dim IdChannel As Integer
         Dim ClockCounter As Int32
         Dim WheelStepCounter As Int32
         Dim Code As Int32 = 0
@@ -1433,9 +1433,9 @@ Public Class DataManager
 
             While CurrentRec > 0
 
-                CurrentRec = DxiAcq.GetSweep(CurrentRec, FileNp, NewVersion, IdSweep, ClockCounter, WheelStepCounter, PData)
-                If IdSweep > 0 And IdSweep <= MySystemConfig.Channels.Count Then
-                    res = AddSweep(IdSweep, Code, ClockCounter, WheelStepCounter, PData)
+                CurrentRec = DxiAcq.GetSweep(CurrentRec, FileNp, NewVersion, IdChannel, ClockCounter, WheelStepCounter, PData)
+                If IdChannel > 0 And IdChannel <= MySystemConfig.Channels.Count Then
+                    res = AddSweep(IdChannel, Code, ClockCounter, WheelStepCounter, PData)
                 End If
 
 
