@@ -577,14 +577,10 @@ Public Class DataManager
         End If
 
         For Each sFoundFile As String In My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "TS_*.txt")
-            Dim TempId As Integer
-
             ' The four digits are read at a fixed offset from the end of the path, which fits
             ' names like "TS_0007_1.txt" with a one-digit array number: the slice gives "0007", so
             ' 7.
-            TempId = CInt(Mid$(sFoundFile, Len(sFoundFile) - 9, 4))
-
-            If TempId = IdSwath Then
+            If CInt(Mid$(sFoundFile, Len(sFoundFile) - 9, 4)) = IdSwath Then
                 Kill(sFoundFile)
             End If
         Next
@@ -607,7 +603,6 @@ Public Class DataManager
     Public Sub GetIdSwath(ByRef IdSwath As ArrayList)
 
         Dim DxiAcq As New DXI_In
-        Dim mFileName As String
         Dim Duplicate As Boolean
         Dim I As Integer, J As Integer
         Dim FoundFiles As ReadOnlyCollection(Of String)
@@ -618,8 +613,7 @@ Public Class DataManager
 
         For Each sFoundFile As String In FoundFiles
 
-            mFileName = sFoundFile
-            DxiAcq.ReadHeader(mFileName)
+            DxiAcq.ReadHeader(sFoundFile)
             Duplicate = False
             For J = 0 To IdSwath.Count - 1
                 If DxiAcq.IdSwath = IdSwath.Item(J) Then
@@ -640,14 +634,12 @@ Public Class DataManager
     ''' </summary>
     Public Function GetLastIdSwath() As Integer
         Dim DxiAcq As New DXI_In
-        Dim mFileName As String
 
         GetLastIdSwath = 0
 
         For Each sFoundFile As String In My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")
 
-            mFileName = sFoundFile
-            DxiAcq.ReadHeader(mFileName)
+            DxiAcq.ReadHeader(sFoundFile)
             If DxiAcq.IdSwath > GetLastIdSwath Then
                 GetLastIdSwath = DxiAcq.IdSwath
             End If
@@ -1089,12 +1081,10 @@ Public Class DataManager
         mRetVal = Me.GetSweepFromX(IdChannel, X, IdSweep)
         If mRetVal Then
 
-            Dim mGPR_SYSTEM_ChannelArray As GPRConfigurationNET.GPR_SYSTEM_ChannelArray = Me.GetArrayFromIdChannel(IdChannel)
-
             ' This turns a per-channel sweep index into a C-scan column by shifting for the
             ' channel offset against the array origin. Example: XOffset 0.3, XMinArray 0.1, XCell
             ' 0.05 gives +4 columns.
-            IdSweep += CInt((ReviewModule.XOffset(IdChannel) - ReviewModule.XMinArray(mGPR_SYSTEM_ChannelArray.Id)) / ReviewModule.XCell(IdChannel))
+            IdSweep += CInt((ReviewModule.XOffset(IdChannel) - ReviewModule.XMinArray(Me.GetArrayFromIdChannel(IdChannel).Id)) / ReviewModule.XCell(IdChannel))
 
         End If
 
