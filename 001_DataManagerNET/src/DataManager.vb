@@ -363,13 +363,13 @@ Public Class DataManager
         If SelectedSwathIndex = 0 Then
             If StatusAcq = True Then
                 ' Fixed request: synth type 1, data type 4, depth 0 to 2.0.
-                IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, 1, 4, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
+                IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, MyVar.MaxValue, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
                 If IdMarker = 0 Then
                     mRetVal = IdMarker2
                 End If
             End If
         Else
-            ReviewModule.GetCscan(IdArray, 4, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
+            ReviewModule.GetCscan(IdArray, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
         End If
 
         If CampX > 0 Then
@@ -391,11 +391,11 @@ Public Class DataManager
                     If SelectedSwathIndex = 0 Then
                         If StatusAcq = True Then
 
-                            IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(I).Polarization, MySystemConfig.ChannelsArray(I).Freq_MHz, 1, 4, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
+                            IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(I).Polarization, MySystemConfig.ChannelsArray(I).Freq_MHz, MyVar.MaxValue, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
 
                         End If
                     Else
-                        ReviewModule.GetCscan(IdArray2, 4, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
+                        ReviewModule.GetCscan(IdArray2, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
                     End If
 
 
@@ -877,7 +877,7 @@ Public Class DataManager
 
             ' For ApplicationType 1 this returns early. StatusAcq stays True and
             ' SelectedSwathIndex still points at the live swath.
-            If MyVar.ApplicationType = 1 Then
+            If MyVar.ApplicationType = MyVar.GPRScoutApp Then
 
                 Exit Sub
 
@@ -1143,7 +1143,7 @@ Public Class DataManager
             If Not (Swath Is Nothing) Then
                 Dim Xtmp, XMin, XMax As Single
 
-                Swath.GetCurrentX(1, 1, XMin, XMax, Xtmp)
+                Swath.GetCurrentX(1, MyVar.RawData, XMin, XMax, Xtmp)
                 X = Xtmp - XOffset
 
             End If
@@ -1253,7 +1253,7 @@ Public Class DataManager
 
     Public Sub OrfeusApplication()
 
-        MyVar.ApplicationType = 2
+        MyVar.ApplicationType = MyVar.OrfeusApp
 
     End Sub
 
@@ -1361,7 +1361,7 @@ Public Class DataManager
         Dim res As Integer
         Dim Msg As String
 
-        If MyVar.ApplicationType = 1 Then
+        If MyVar.ApplicationType = MyVar.GPRScoutApp Then
             ofd = New System.Windows.Forms.OpenFileDialog
             res = 1
             Msg = "Select the file for the sky calibration "
@@ -1501,7 +1501,7 @@ Public Class DataManager
             CampX = 0
             ' Live C-scans are laid out channel by channel, stored ones sweep by sweep.
             If SelectedSwathIndex = 0 Then
-                If StatusAcq Then Swath.MyData(MyVar.DetectionData).GetCscan(Arr.Polarization, Arr.Freq_MHz, 1, 1, Swath.TrajectoryManager.NMarkers, 0, MyVar.CScanMaxDepth, CampX, XStart, Value)
+                If StatusAcq Then Swath.MyData(MyVar.DetectionData).GetCscan(Arr.Polarization, Arr.Freq_MHz, MyVar.MaxValue, 1, Swath.TrajectoryManager.NMarkers, 0, MyVar.CScanMaxDepth, CampX, XStart, Value)
                 StepX = 1
                 StepY = CampX
             Else
