@@ -606,7 +606,7 @@ Module ReviewModule
         Dim CurrentArray As GPR_SYSTEM_ChannelArray
         Dim iSweep As Integer
         Dim i As Integer
-        Dim nSweep As Double
+        Dim DeltaTime As Double
         Dim MinDeltaTime As Double
         Dim MinDeltaSweep As Integer
         Static CTS() As Single 'Array Cscan timestamp
@@ -625,9 +625,9 @@ Module ReviewModule
         MinDeltaSweep = 0
         If Idmarker > 0 And Idmarker <= MyTrajectoryManager.NMarkers Then
             For iSweep = 1 To nCTS
-                nSweep = Math.Abs(MyTrajectoryManager.Points(Idmarker).Time - CTS(iSweep))
-                If nSweep < MinDeltaTime And (CTS(iSweep) > 0.00001 Or iSweep = 1) Then
-                    MinDeltaTime = nSweep
+                DeltaTime = Math.Abs(MyTrajectoryManager.Points(Idmarker).Time - CTS(iSweep))
+                If DeltaTime < MinDeltaTime And (CTS(iSweep) > 0.00001 Or iSweep = 1) Then
+                    MinDeltaTime = DeltaTime
                     MinDeltaSweep = iSweep
                 End If
             Next iSweep
@@ -847,25 +847,25 @@ Module ReviewModule
         Dim lBuffer As Long
         Dim i0 As Integer
         Dim i1 As Integer
-        Dim Channel As GPR_SYSTEM_ChannelArray
+        Dim CurrentArray As GPR_SYSTEM_ChannelArray
         Dim Unlimited As Boolean
         Dim IdCh As Integer
 
 
         lBuffer = 0
-        Channel = MySystemConfig.ChannelsArray.Item(IdArray - 1)
+        CurrentArray = MySystemConfig.ChannelsArray.Item(IdArray - 1)
         Unlimited = False
 
         'Calcola di quanti punti si sposta su dx tra ogni Scan
         'Calcola gli ID dei sweep relativi
         'Calcola i Sample da prendere!
-        If Channel Is Nothing = True Then
+        If CurrentArray Is Nothing = True Then
             Exit Sub
         End If
-        CampX = Channel.Channels.Count
+        CampX = CurrentArray.Channels.Count
 
-        For l = 0 To Channel.Channels.Count - 1
-            IdCh = Channel.Channels.Item(l).Id
+        For l = 0 To CurrentArray.Channels.Count - 1
+            IdCh = CurrentArray.Channels.Item(l).Id
 
             ' Each channel has its own offset, so the same X maps to a different sweep on each
             ' channel.
@@ -886,7 +886,7 @@ Module ReviewModule
                 For l1 = 1 To CampDepth
                     Depth(l1) = ((l1 - 1) * ChannelDepthCell(IdCh, DataType)) + DepthMin
                 Next l1
-                ReDim Value(ChannelSamples(IdCh, DataType) * CInt(Channel.Channels.Count))
+                ReDim Value(ChannelSamples(IdCh, DataType) * CInt(CurrentArray.Channels.Count))
             End If
 
             Call DXIin.GetBscanFromBuffer(Path, MySystemConfig, IdSwath, IdCh, DataType, IdSamp, IdSamp, i0, i1, lBuffer, Value)
