@@ -156,7 +156,6 @@ Module ReviewModule
     End Sub
     Public Sub UpDate()
         Dim i As Integer
-        Dim file As String
         Dim FilesInFolder2 As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         Dim ScanF As ScanFileInfo
 
@@ -172,8 +171,7 @@ Module ReviewModule
         FilesInFolder2 = My.Computer.FileSystem.GetFiles(Path, FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")
         FilesScan.Clear()
         For i = 0 To FilesInFolder2.Count - 1
-            file = FilesInFolder2.Item(i).ToString
-            Call DXIin.ReadHeader(file)
+            Call DXIin.ReadHeader(FilesInFolder2.Item(i))
             ScanF = New ScanFileInfo
             ScanF.Init(DXIin)
             FilesScan.Add(ScanF)
@@ -886,7 +884,7 @@ Module ReviewModule
                 For l1 = 1 To CampDepth
                     Depth(l1) = ((l1 - 1) * ChannelDepthCell(IdCh, DataType)) + DepthMin
                 Next l1
-                ReDim Value(ChannelSamples(IdCh, DataType) * CInt(CurrentArray.Channels.Count))
+                ReDim Value(ChannelSamples(IdCh, DataType) * CurrentArray.Channels.Count)
             End If
 
             Call DXIin.GetBscanFromBuffer(Path, MySystemConfig, IdSwath, IdCh, DataType, IdSamp, IdSamp, i0, i1, lBuffer, Value)
