@@ -205,11 +205,11 @@ Module ReviewModule
     ''' DXI_Swath.Init sets them; the other types hold the channel's samples.
     ''' </summary>
     Private Function ChannelSamples(ByVal IdChannel As Integer, ByVal DataType As Integer) As Integer
-        If DataType = 4 Then Return NumLayersForDetection(IdChannel)
+        If DataType = DetectionData Then Return NumLayersForDetection(IdChannel)
         Return nSamplers(IdChannel)
     End Function
     Private Function ChannelDepthCell(ByVal IdChannel As Integer, ByVal DataType As Integer) As Single
-        If DataType = 4 Then Return CScanMaxDepth / NumLayersForDetection(IdChannel)
+        If DataType = DetectionData Then Return CScanMaxDepth / NumLayersForDetection(IdChannel)
         Return DepthCell(IdChannel)
     End Function
     Public Function GetSweepFromX(ByVal IdChannel As Integer, ByVal X As Single, ByRef IdSweep As Integer) As Boolean
@@ -228,7 +228,7 @@ Module ReviewModule
         Dim ScanF As New ScanFileInfo
         For i = 1 To FilesScan.Count
             ' Only DataType 1 files set the sweep limit here.
-            If FilesScan.Item(i).IdSwath = IdSwath And FilesScan.Item(i).DataType = 1 Then
+            If FilesScan.Item(i).IdSwath = IdSwath And FilesScan.Item(i).DataType = RawData Then
                 nFileSwath = Math.Max(nFileSwath, FilesScan.Item(i).IDSweepMax(IdChannel))
             End If
         Next i
@@ -548,7 +548,7 @@ Module ReviewModule
 
             'Il metodo prevede che le linee siano allineate a DepthMax
             'Cerco Indice di partenza e di stop asse Y(Profondità)
-            If DataType = 4 Then
+            If DataType = DetectionData Then
                 IdSampYMin = 1
                 IdSampYMax = 1
             Else
@@ -705,7 +705,7 @@ Module ReviewModule
             FileCScan = Path2 & "\CScan_0" & CStr(Array.Id) + ".CScan"
             CampYMax = 0
 
-            For DataType = 4 To 3 Step -1
+            For DataType = DetectionData To MigratedData Step -1
                 nCscanFile = 0
                 For l = 1 To FilesScan.Count
                     If FilesScan.Item(l).IdSwath = IdSwath And FilesScan.Item(l).DataType = DataType Then
@@ -715,7 +715,7 @@ Module ReviewModule
                 Next l
 
                 If nCscanFile > 0 Then
-                    If DataType = 3 Then
+                    If DataType = MigratedData Then
                         If CampYMax = 0 Then
                             ' The header of the last matching file supplies IdSweepMax for each
                             ' channel.
