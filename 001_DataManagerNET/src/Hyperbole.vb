@@ -45,7 +45,7 @@ Public Class Hyperbole
 
         MyChannel = Channel
 
-        Dim XTmp, ZTmp, Dist As Single
+        Dim ZTmp, Dist As Single
         Dim ZStart, ZStop As Single
         Dim XStart, XStop As Single
         Dim CampValue() As Single
@@ -78,10 +78,10 @@ Public Class Hyperbole
         ' This picks the sample whose depth is closest to Depth. The starting Dist of 1000 acts as
         ' an upper bound.
         For i = 1 To CampDepth
-            XTmp = Math.Abs(DepthArray(i) - Depth)
-            If XTmp < Dist Then
+            ZTmp = Math.Abs(DepthArray(i) - Depth)
+            If ZTmp < Dist Then
                 IdSample = i
-                Dist = XTmp
+                Dist = ZTmp
             End If
         Next
         MyMarker = FindTop(IdSweep, IdSample, PropVel)
@@ -159,7 +159,7 @@ Public Class Hyperbole
     End Function
 
 
-    Private Function ExtimatePropVel(ByVal BScan As GPR_SYSTEM_Channel,
+    Private Function ExtimatePropVel(ByVal Channel As GPR_SYSTEM_Channel,
                                 ByVal IdSweep As Integer,
                                 ByVal IdSample As Integer)
         Dim I, J, ISweep, ISample As Integer

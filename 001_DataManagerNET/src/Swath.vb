@@ -331,7 +331,7 @@ Friend Class Swath
         Dim z02 As Single
         Dim XH As Single
         Dim Z As Single
-        Dim DeltaZ As Single
+        Dim Dx As Single
         Dim j As Integer
 
         ' Depth per sample, halved because the travel time is two-way.
@@ -345,12 +345,12 @@ Friend Class Swath
             r = SelectedPoint.IdSample
             Camp = 0
 
-            DeltaZ = 0
+            Dx = 0
             ' Ends once the curve passes the last sample of the trace.
             While r < Me.SelectedChannel.NSamples
                 Camp += 1
-                DeltaZ = DeltaZ + XH
-                Z = CSng(Math.Sqrt(DeltaZ * DeltaZ + z02 * z02))
+                Dx = Dx + XH
+                Z = CSng(Math.Sqrt(Dx * Dx + z02 * z02))
                 r = CInt(Z / Alfa)
                 If j = 2 Then
                     DeltaX(Camp) = Camp

@@ -98,9 +98,9 @@ Public Class TrajectoryManager
         ' Scales the measured distances to the new length. Example: distances 0, 3 and 5 with
         ' NewLenght 10 become 0, 6 and 10. At 0.001 or less the measured distances are kept.
         If NewLenght > 0.001 Then
-            Dim fdd As Single = NewLenght / CurvAbs(NMarkers)
+            Dim ScaleFactor As Single = NewLenght / CurvAbs(NMarkers)
             For i = 1 To NMarkers
-                CurvAbs(i) = CurvAbs(i) * fdd
+                CurvAbs(i) = CurvAbs(i) * ScaleFactor
             Next
         End If
         For i = 1 To NMarkers
