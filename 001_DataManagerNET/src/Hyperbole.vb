@@ -63,7 +63,7 @@ Public Class Hyperbole
 
         ReDim DepthArray(0)
         ReDim ZArray(0)
-        DataManager.GetBscan(Channel.Id, 2, XStart, XStop, ZStart, ZStop, CampX, CampDepth, DepthArray, ZArray)
+        DataManager.GetBscan(Channel.Id, MyVar.StdProcessData, XStart, XStop, ZStart, ZStop, CampX, CampDepth, DepthArray, ZArray)
 
         Camp = CampX * CampDepth
         ReDim ValueStandard(Camp)

@@ -53,7 +53,7 @@ Friend Class Swath
         MyData(1) = Nothing
 
         MyData(1) = New DXI_Swath
-        MyData(1).MyDataType = 1
+        MyData(1).MyDataType = MyVar.RawData
         ' Each level receives the collection before its own step name is added: level 1 sees no
         ' steps, level 2 sees one, and so on.
         MyData(1).Init(Me.MySystemConfig, 8096, ZonePath, CollProcStep, Me)
@@ -62,21 +62,21 @@ Friend Class Swath
         MyData(2) = Nothing
 
         MyData(2) = New DXI_Swath
-        MyData(2).MyDataType = 2
+        MyData(2).MyDataType = MyVar.StdProcessData
         MyData(2).Init(Me.MySystemConfig, 8096, ZonePath, CollProcStep, Me)
         CollProcStep.Add("MIGRATION")
 
         MyData(3) = Nothing
 
         MyData(3) = New DXI_Swath
-        MyData(3).MyDataType = 3
+        MyData(3).MyDataType = MyVar.MigratedData
         MyData(3).Init(Me.MySystemConfig, 8096, ZonePath, CollProcStep, Me)
         CollProcStep.Add("DETECTION")
 
         MyData(4) = Nothing
 
         MyData(4) = New DXI_Swath
-        MyData(4).MyDataType = 4
+        MyData(4).MyDataType = MyVar.DetectionData
         ' The detection level is sized by the layer count instead of 8096.
         MyData(4).Init(Me.MySystemConfig, MyVar.NumLayersForDetection(1), ZonePath, CollProcStep, Me)
 

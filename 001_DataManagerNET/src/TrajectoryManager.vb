@@ -362,7 +362,7 @@ Public Class TrajectoryManager
 
                     ModuleGeographical.UpdateLastMarker(Points(NMarkers).Time, Points(NMarkers).XH, Points(NMarkers).YH, Points(NMarkers).ZH)
                 Else
-                    ReturnCode = &H82
+                    ReturnCode = Error_JumpPosition
                 End If
             End If
         End If
