@@ -335,11 +335,8 @@ Public Class DataManager
         Dim IdMarker As Integer
         Dim idx As Integer
 
-        Dim miSweep As Integer = 0
-
         Dim mRetVal As Integer = 0
 
-        Dim idChannel As Integer
         Dim nChannels As Int32 = 0
         Dim mYsArray() As Single = New Single(1) {}
         Dim IdArray As Int32 = 0
@@ -604,7 +601,7 @@ Public Class DataManager
 
         Dim DxiAcq As New DXI_In
         Dim Duplicate As Boolean
-        Dim I As Integer, J As Integer
+        Dim J As Integer
         Dim FoundFiles As ReadOnlyCollection(Of String)
 
         FoundFiles = My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")

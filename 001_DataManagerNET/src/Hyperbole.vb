@@ -48,7 +48,6 @@ Public Class Hyperbole
         Dim ZTmp, Dist As Single
         Dim ZStart, ZStop As Single
         Dim XStart, XStop As Single
-        Dim CampValue() As Single
         Dim DepthArray() As Single
         Dim IdSweep, IdSample As Integer
         Dim ZArray() As Short
@@ -162,7 +161,7 @@ Public Class Hyperbole
     Private Function ExtimatePropVel(ByVal Channel As GPR_SYSTEM_Channel,
                                 ByVal IdSweep As Integer,
                                 ByVal IdSample As Integer)
-        Dim I, J, ISweep, ISample As Integer
+        Dim I, J As Integer
         Dim PropVel As Object, TmpPropVel As Single
         Dim VMax, TmpVMax As Single
 
@@ -190,7 +189,6 @@ Public Class Hyperbole
 
     Private Sub FindPropVel(ByVal IdSweep As Integer, ByVal IdSample As Integer, ByRef PropVel As Single, ByRef Vmax As Single)
 
-        Dim S As Integer
         Dim thisPropVel, v As Single
 
         Dim StepPV As Integer

@@ -250,12 +250,8 @@ Public Class TrajectoryManager
     ''' </summary>
     Public Function GetCurrentSwathInfo(ByVal OriginalData As Boolean, ByRef FileGec_0 As String, ByRef Direction As String, ByRef InvertedDirection As Boolean, _
                                         ByRef TCoord As Single, ByRef LCoord As Single) As Integer
-        Dim i As Integer
-
         Dim NFileR As Integer
         Dim String_Read As String
-
-        i = 0
 
         If Not OriginalData Or Not My.Computer.FileSystem.FileExists(FileGec_0) Then
 
@@ -293,7 +289,7 @@ Public Class TrajectoryManager
 
         End If
 
-        GetCurrentSwathInfo = i
+        GetCurrentSwathInfo = 0
 
     End Function
 
