@@ -1387,7 +1387,7 @@ Public Class DataManager
     Private Sub ReloadThisFile(ByVal IdSwath As Integer, ByVal FileName As String)
         Dim i As Integer
         Dim res As Integer
-        Dim FileNp As String
+        Dim SweepCode As String
         Dim DxiAcq As DXI_In
         Dim CurrentRec As Long
         Dim NData As Integer
@@ -1404,7 +1404,7 @@ Public Class DataManager
         Dim PData(MaxSamples) As Int16
         CurrentRec = 0
         NData = 0
-        FileNp = ""
+        SweepCode = ""
 
         DxiAcq = New DXI_In
 
@@ -1420,7 +1420,7 @@ Public Class DataManager
 
             While CurrentRec > 0
 
-                CurrentRec = DxiAcq.GetSweep(CurrentRec, FileNp, NewVersion, IdChannel, ClockCounter, WheelStepCounter, PData)
+                CurrentRec = DxiAcq.GetSweep(CurrentRec, SweepCode, NewVersion, IdChannel, ClockCounter, WheelStepCounter, PData)
                 If IdChannel > 0 And IdChannel <= MySystemConfig.Channels.Count Then
                     res = AddSweep(IdChannel, Code, ClockCounter, WheelStepCounter, PData)
                 End If
