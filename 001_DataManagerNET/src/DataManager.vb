@@ -1260,7 +1260,6 @@ Public Class DataManager
     ''' "Swath_NNNN" folder already exists.
     ''' </summary>
     Public Sub MakeCScanFiles(ByVal IdSwath As Integer)
-        Dim AcqArray As ACQ_ChArray = Nothing
         Dim I As Integer, J As Integer
         Dim S As String
         Dim CampY As Integer
@@ -1269,8 +1268,6 @@ Public Class DataManager
 
         S = ZonePath & "\" & "Swath_" & Mid(CStr(10000 + IdSwath), 2, 4)
         If (IdSwath = 0) Or My.Computer.FileSystem.DirectoryExists(S) Then Exit Sub
-
-        AcqArray = Nothing
 
         For I = 0 To MySystemConfig.ChannelsArray.Count - 1
 

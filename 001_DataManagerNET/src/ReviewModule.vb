@@ -179,7 +179,6 @@ Module ReviewModule
     End Sub
     Public Sub GetBscanInfo(ByVal IdChannel As Integer, ByVal DataType As Integer, ByRef CampX As Integer, ByRef XMin As Single, ByRef X_Cell As Single, ByRef CampDepth As Integer, ByRef DepthMin As Single, ByRef Depth_Cell As Single)
         Dim i As Integer
-        Dim ScanF As New ScanFileInfo
 
         'Analisi del Primo Scan file relativo allo swath attuale
         CampX = 0
@@ -225,7 +224,6 @@ Module ReviewModule
         'Analisi del Primo Scan file relativo allo swath attuale
         'Determinazione massimo numero di sweep
         nFileSwath = 0
-        Dim ScanF As New ScanFileInfo
         For i = 1 To FilesScan.Count
             ' Only DataType 1 files set the sweep limit here.
             If FilesScan.Item(i).IdSwath = IdSwath And FilesScan.Item(i).DataType = RawData Then

@@ -59,7 +59,6 @@ Public Class TrajectoryManager
     Public Sub EndPhase(ByVal LastTimeStamp As Double, ByVal FileGec As String)
 
         Dim Delta As Single
-        Dim NewPoint As New Marker
 
         Delta = 2.0#
 
