@@ -260,12 +260,12 @@ Public Class DataManager
         Dim mSystemChannel As GPRConfigurationNET.GPR_SYSTEM_Channel
         Dim mSystemChannelArray As GPRConfigurationNET.GPR_SYSTEM_ChannelArray
 
-        Dim mIdArray As Int32 = Me.GetIdArray(IdArray)
-        Dim mXMaxTmp As Integer
+        Dim mArrayIndex As Int32 = Me.GetArrayIndex(IdArray)
+        Dim mCampXTmp As Integer
         Dim mXMinTmp As Single
         Dim mXMax As Single
 
-        mSystemChannelArray = CType(MySystemConfig.ChannelsArray(mIdArray), GPRConfigurationNET.GPR_SYSTEM_ChannelArray)
+        mSystemChannelArray = CType(MySystemConfig.ChannelsArray(mArrayIndex), GPRConfigurationNET.GPR_SYSTEM_ChannelArray)
 
         XMin = -1000000.0F
         mXMax = 1000000.0F
@@ -274,10 +274,10 @@ Public Class DataManager
 
             mSystemChannel = CType(mSystemChannelArray.Channels(mIdChannel), GPRConfigurationNET.GPR_SYSTEM_Channel)
 
-            Me.GetBscanInfo(mSystemChannel.Id, DataType, mXMaxTmp, mXMinTmp, XCell, CampDepth, DepthMin, DepthCell)
+            Me.GetBscanInfo(mSystemChannel.Id, DataType, mCampXTmp, mXMinTmp, XCell, CampDepth, DepthMin, DepthCell)
 
             XMin = Math.Max(XMin, mXMinTmp)
-            mXMax = Math.Min(mXMax, mXMinTmp + ((mXMaxTmp - 1) * XCell))
+            mXMax = Math.Min(mXMax, mXMinTmp + ((mCampXTmp - 1) * XCell))
 
         Next
 
@@ -296,7 +296,7 @@ Public Class DataManager
 
         If SelectedSwathIndex = 0 And StatusAcq = True Then
 
-            Dim idx As Int32 = Me.GetIdArray(IdArray)
+            Dim idx As Int32 = Me.GetArrayIndex(IdArray)
 
             If Not (Swath Is Nothing) Then
                 mRetVal = 0
@@ -335,11 +335,8 @@ Public Class DataManager
         Dim IdMarker As Integer
         Dim idx As Integer
 
-        Dim miSweep As Integer = 0
+        Dim mRetVal As Integer = 0
 
-        Dim Neguide As Integer = 0
-
-        Dim idChannel As Integer
         Dim nChannels As Int32 = 0
         Dim mYsArray() As Single = New Single(1) {}
         Dim IdArray As Int32 = 0
@@ -358,28 +355,28 @@ Public Class DataManager
 
         Next
 
-        Neguide = 0
+        mRetVal = 0
 
         If SelectedSwathIndex = 0 Then
             If StatusAcq = True Then
                 ' Fixed request: synth type 1, data type 4, depth 0 to 2.0.
-                IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, 1, 4, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
+                IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, MyVar.MaxValue, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
                 If IdMarker = 0 Then
-                    Neguide = IdMarker2
+                    mRetVal = IdMarker2
                 End If
             End If
         Else
-            ReviewModule.GetCscan(IdArray, 4, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
+            ReviewModule.GetCscan(IdArray, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, CampX, J2Buffer)
         End If
 
         If CampX > 0 Then
 
             For I As Integer = 0 To MySystemConfig.ChannelsArray.Count - 1
                 Dim TempJ2 As Int16()
-                Dim IdChannel2 As Int32
+                Dim IdArray2 As Int32
                 If I <> idx Then
                     Dim tempCampX As Int32
-                    IdChannel2 = MySystemConfig.ChannelsArray(I).Id
+                    IdArray2 = MySystemConfig.ChannelsArray(I).Id
                     Dim mytempYsarray(MySystemConfig.ChannelsArray(I).Channels.Count) As Single
 
                     ReDim TempJ2(1)
@@ -391,11 +388,11 @@ Public Class DataManager
                     If SelectedSwathIndex = 0 Then
                         If StatusAcq = True Then
 
-                            IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(I).Polarization, MySystemConfig.ChannelsArray(I).Freq_MHz, 1, 4, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
+                            IdMarker = Swath.GetCscan(MySystemConfig.ChannelsArray(I).Polarization, MySystemConfig.ChannelsArray(I).Freq_MHz, MyVar.MaxValue, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
 
                         End If
                     Else
-                        ReviewModule.GetCscan(IdChannel2, 4, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
+                        ReviewModule.GetCscan(IdArray2, MyVar.DetectionData, IdMarker1, IdMarker2, 0, 2.0, tempCampX, TempJ2)
                     End If
 
 
@@ -409,7 +406,7 @@ Public Class DataManager
 
         End If
 
-        Return Neguide
+        Return mRetVal
 
     End Function
 
@@ -423,7 +420,7 @@ Public Class DataManager
             If StatusAcq Then
 
                 mRetVal = 0
-                Dim idx As Integer = Me.GetIdArray(IdArray)
+                Dim idx As Integer = Me.GetArrayIndex(IdArray)
                 If idx <> -1 Then
                     mRetVal = Swath.GetCscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, SynthType, DataType, IdMarker1, IdMarker2, DepthMin, DepthMax, Camp_X, Value)
                 End If
@@ -468,7 +465,7 @@ Public Class DataManager
         If SelectedSwathIndex = 0 Then
 
             If StatusAcq Then
-                Dim idx As Integer = Me.GetIdArray(IdArray)
+                Dim idx As Integer = Me.GetArrayIndex(IdArray)
 
                 If idx <> -1 Then
                     Swath.GetTscan(MySystemConfig.ChannelsArray(idx).Polarization, MySystemConfig.ChannelsArray(idx).Freq_MHz, DataType, X, DepthMin, DepthMax, CampX, CampDepth, Depth, Value)
@@ -577,14 +574,10 @@ Public Class DataManager
         End If
 
         For Each sFoundFile As String In My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "TS_*.txt")
-            Dim TempId As Integer
-
             ' The four digits are read at a fixed offset from the end of the path, which fits
             ' names like "TS_0007_1.txt" with a one-digit array number: the slice gives "0007", so
             ' 7.
-            TempId = CInt(Mid$(sFoundFile, Len(sFoundFile) - 9, 4))
-
-            If TempId = IdSwath Then
+            If CInt(Mid$(sFoundFile, Len(sFoundFile) - 9, 4)) = IdSwath Then
                 Kill(sFoundFile)
             End If
         Next
@@ -607,9 +600,8 @@ Public Class DataManager
     Public Sub GetIdSwath(ByRef IdSwath As ArrayList)
 
         Dim DxiAcq As New DXI_In
-        Dim mFileName As String
         Dim Duplicate As Boolean
-        Dim I As Integer, J As Integer
+        Dim J As Integer
         Dim FoundFiles As ReadOnlyCollection(Of String)
 
         FoundFiles = My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")
@@ -618,8 +610,7 @@ Public Class DataManager
 
         For Each sFoundFile As String In FoundFiles
 
-            mFileName = sFoundFile
-            DxiAcq.ReadHeader(mFileName)
+            DxiAcq.ReadHeader(sFoundFile)
             Duplicate = False
             For J = 0 To IdSwath.Count - 1
                 If DxiAcq.IdSwath = IdSwath.Item(J) Then
@@ -640,14 +631,12 @@ Public Class DataManager
     ''' </summary>
     Public Function GetLastIdSwath() As Integer
         Dim DxiAcq As New DXI_In
-        Dim mFileName As String
 
         GetLastIdSwath = 0
 
         For Each sFoundFile As String In My.Computer.FileSystem.GetFiles(ZonePath, FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")
 
-            mFileName = sFoundFile
-            DxiAcq.ReadHeader(mFileName)
+            DxiAcq.ReadHeader(sFoundFile)
             If DxiAcq.IdSwath > GetLastIdSwath Then
                 GetLastIdSwath = DxiAcq.IdSwath
             End If
@@ -885,7 +874,7 @@ Public Class DataManager
 
             ' For ApplicationType 1 this returns early. StatusAcq stays True and
             ' SelectedSwathIndex still points at the live swath.
-            If MyVar.ApplicationType = 1 Then
+            If MyVar.ApplicationType = MyVar.GPRScoutApp Then
 
                 Exit Sub
 
@@ -1024,7 +1013,7 @@ Public Class DataManager
     Public Function GetCursorX(ByVal IdArray As Integer) As Single
         Dim mRetVal As Single
 
-        Dim IndexOfTheArray As Integer = Me.GetIdArray(IdArray)
+        Dim IndexOfTheArray As Integer = Me.GetArrayIndex(IdArray)
 
         mRetVal = 0.0
 
@@ -1089,12 +1078,10 @@ Public Class DataManager
         mRetVal = Me.GetSweepFromX(IdChannel, X, IdSweep)
         If mRetVal Then
 
-            Dim mGPR_SYSTEM_ChannelArray As GPRConfigurationNET.GPR_SYSTEM_ChannelArray = Me.GetArrayFromIdChannel(IdChannel)
-
             ' This turns a per-channel sweep index into a C-scan column by shifting for the
             ' channel offset against the array origin. Example: XOffset 0.3, XMinArray 0.1, XCell
             ' 0.05 gives +4 columns.
-            IdSweep += CInt((ReviewModule.XOffset(IdChannel) - ReviewModule.XMinArray(mGPR_SYSTEM_ChannelArray.Id)) / ReviewModule.XCell(IdChannel))
+            IdSweep += CInt((ReviewModule.XOffset(IdChannel) - ReviewModule.XMinArray(Me.GetArrayFromIdChannel(IdChannel).Id)) / ReviewModule.XCell(IdChannel))
 
         End If
 
@@ -1153,7 +1140,7 @@ Public Class DataManager
             If Not (Swath Is Nothing) Then
                 Dim Xtmp, XMin, XMax As Single
 
-                Swath.GetCurrentX(1, 1, XMin, XMax, Xtmp)
+                Swath.GetCurrentX(1, MyVar.RawData, XMin, XMax, Xtmp)
                 X = Xtmp - XOffset
 
             End If
@@ -1168,11 +1155,11 @@ Public Class DataManager
 
     ' E) GESTIONE DELL'IMAGEBOX 
     '***************************************
-    Private Function GetIdArray(ByVal IdArray As Integer) As Integer
+    Private Function GetArrayIndex(ByVal IdArray As Integer) As Integer
 
         Dim I As Integer
 
-        GetIdArray = -1
+        GetArrayIndex = -1
 
         If Not (MySystemConfig Is Nothing) Then
 
@@ -1180,7 +1167,7 @@ Public Class DataManager
 
                 For I = 0 To MySystemConfig.ChannelsArray.Count - 1
                     If MySystemConfig.ChannelsArray(I).Id = IdArray Then
-                        GetIdArray = I
+                        GetArrayIndex = I
                     End If
                 Next
             End If
@@ -1263,7 +1250,7 @@ Public Class DataManager
 
     Public Sub OrfeusApplication()
 
-        MyVar.ApplicationType = 2
+        MyVar.ApplicationType = MyVar.OrfeusApp
 
     End Sub
 
@@ -1273,7 +1260,6 @@ Public Class DataManager
     ''' "Swath_NNNN" folder already exists.
     ''' </summary>
     Public Sub MakeCScanFiles(ByVal IdSwath As Integer)
-        Dim AcqArray As ACQ_ChArray = Nothing
         Dim I As Integer, J As Integer
         Dim S As String
         Dim CampY As Integer
@@ -1282,8 +1268,6 @@ Public Class DataManager
 
         S = ZonePath & "\" & "Swath_" & Mid(CStr(10000 + IdSwath), 2, 4)
         If (IdSwath = 0) Or My.Computer.FileSystem.DirectoryExists(S) Then Exit Sub
-
-        AcqArray = Nothing
 
         For I = 0 To MySystemConfig.ChannelsArray.Count - 1
 
@@ -1371,7 +1355,7 @@ Public Class DataManager
         Dim res As Integer
         Dim Msg As String
 
-        If MyVar.ApplicationType = 1 Then
+        If MyVar.ApplicationType = MyVar.GPRScoutApp Then
             ofd = New System.Windows.Forms.OpenFileDialog
             res = 1
             Msg = "Select the file for the sky calibration "
@@ -1400,12 +1384,12 @@ Public Class DataManager
     Private Sub ReloadThisFile(ByVal IdSwath As Integer, ByVal FileName As String)
         Dim i As Integer
         Dim res As Integer
-        Dim FileNp As String
+        Dim SweepCode As String
         Dim DxiAcq As DXI_In
         Dim CurrentRec As Long
         Dim NData As Integer
         Dim NewVersion As Boolean
-        Dim IdSweep As Integer
+        Dim IdChannel As Integer
         Dim ClockCounter As Int32
         Dim WheelStepCounter As Int32
         Dim Code As Int32 = 0
@@ -1417,7 +1401,7 @@ Public Class DataManager
         Dim PData(MaxSamples) As Int16
         CurrentRec = 0
         NData = 0
-        FileNp = ""
+        SweepCode = ""
 
         DxiAcq = New DXI_In
 
@@ -1433,9 +1417,9 @@ Public Class DataManager
 
             While CurrentRec > 0
 
-                CurrentRec = DxiAcq.GetSweep(CurrentRec, FileNp, NewVersion, IdSweep, ClockCounter, WheelStepCounter, PData)
-                If IdSweep > 0 And IdSweep <= MySystemConfig.Channels.Count Then
-                    res = AddSweep(IdSweep, Code, ClockCounter, WheelStepCounter, PData)
+                CurrentRec = DxiAcq.GetSweep(CurrentRec, SweepCode, NewVersion, IdChannel, ClockCounter, WheelStepCounter, PData)
+                If IdChannel > 0 And IdChannel <= MySystemConfig.Channels.Count Then
+                    res = AddSweep(IdChannel, Code, ClockCounter, WheelStepCounter, PData)
                 End If
 
 
@@ -1511,7 +1495,7 @@ Public Class DataManager
             CampX = 0
             ' Live C-scans are laid out channel by channel, stored ones sweep by sweep.
             If SelectedSwathIndex = 0 Then
-                If StatusAcq Then Swath.MyData(MyVar.DetectionData).GetCscan(Arr.Polarization, Arr.Freq_MHz, 1, 1, Swath.TrajectoryManager.NMarkers, 0, MyVar.CScanMaxDepth, CampX, XStart, Value)
+                If StatusAcq Then Swath.MyData(MyVar.DetectionData).GetCscan(Arr.Polarization, Arr.Freq_MHz, MyVar.MaxValue, 1, Swath.TrajectoryManager.NMarkers, 0, MyVar.CScanMaxDepth, CampX, XStart, Value)
                 StepX = 1
                 StepY = CampX
             Else

@@ -45,10 +45,9 @@ Public Class Hyperbole
 
         MyChannel = Channel
 
-        Dim XTmp, ZTmp, Dist As Single
+        Dim ZTmp, Dist As Single
         Dim ZStart, ZStop As Single
         Dim XStart, XStop As Single
-        Dim CampValue() As Single
         Dim DepthArray() As Single
         Dim IdSweep, IdSample As Integer
         Dim ZArray() As Short
@@ -63,7 +62,7 @@ Public Class Hyperbole
 
         ReDim DepthArray(0)
         ReDim ZArray(0)
-        DataManager.GetBscan(Channel.Id, 2, XStart, XStop, ZStart, ZStop, CampX, CampDepth, DepthArray, ZArray)
+        DataManager.GetBscan(Channel.Id, MyVar.StdProcessData, XStart, XStop, ZStart, ZStop, CampX, CampDepth, DepthArray, ZArray)
 
         Camp = CampX * CampDepth
         ReDim ValueStandard(Camp)
@@ -78,10 +77,10 @@ Public Class Hyperbole
         ' This picks the sample whose depth is closest to Depth. The starting Dist of 1000 acts as
         ' an upper bound.
         For i = 1 To CampDepth
-            XTmp = Math.Abs(DepthArray(i) - Depth)
-            If XTmp < Dist Then
+            ZTmp = Math.Abs(DepthArray(i) - Depth)
+            If ZTmp < Dist Then
                 IdSample = i
-                Dist = XTmp
+                Dist = ZTmp
             End If
         Next
         MyMarker = FindTop(IdSweep, IdSample, PropVel)
@@ -159,10 +158,10 @@ Public Class Hyperbole
     End Function
 
 
-    Private Function ExtimatePropVel(ByVal BScan As GPR_SYSTEM_Channel,
+    Private Function ExtimatePropVel(ByVal Channel As GPR_SYSTEM_Channel,
                                 ByVal IdSweep As Integer,
                                 ByVal IdSample As Integer)
-        Dim I, J, ISweep, ISample As Integer
+        Dim I, J As Integer
         Dim PropVel As Object, TmpPropVel As Single
         Dim VMax, TmpVMax As Single
 
@@ -190,7 +189,6 @@ Public Class Hyperbole
 
     Private Sub FindPropVel(ByVal IdSweep As Integer, ByVal IdSample As Integer, ByRef PropVel As Single, ByRef Vmax As Single)
 
-        Dim S As Integer
         Dim thisPropVel, v As Single
 
         Dim StepPV As Integer

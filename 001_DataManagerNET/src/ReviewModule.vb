@@ -156,7 +156,6 @@ Module ReviewModule
     End Sub
     Public Sub UpDate()
         Dim i As Integer
-        Dim file As String
         Dim FilesInFolder2 As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         Dim ScanF As ScanFileInfo
 
@@ -172,8 +171,7 @@ Module ReviewModule
         FilesInFolder2 = My.Computer.FileSystem.GetFiles(Path, FileIO.SearchOption.SearchTopLevelOnly, "*.Scan")
         FilesScan.Clear()
         For i = 0 To FilesInFolder2.Count - 1
-            file = FilesInFolder2.Item(i).ToString
-            Call DXIin.ReadHeader(file)
+            Call DXIin.ReadHeader(FilesInFolder2.Item(i))
             ScanF = New ScanFileInfo
             ScanF.Init(DXIin)
             FilesScan.Add(ScanF)
@@ -181,7 +179,6 @@ Module ReviewModule
     End Sub
     Public Sub GetBscanInfo(ByVal IdChannel As Integer, ByVal DataType As Integer, ByRef CampX As Integer, ByRef XMin As Single, ByRef X_Cell As Single, ByRef CampDepth As Integer, ByRef DepthMin As Single, ByRef Depth_Cell As Single)
         Dim i As Integer
-        Dim ScanF As New ScanFileInfo
 
         'Analisi del Primo Scan file relativo allo swath attuale
         CampX = 0
@@ -207,11 +204,11 @@ Module ReviewModule
     ''' DXI_Swath.Init sets them; the other types hold the channel's samples.
     ''' </summary>
     Private Function ChannelSamples(ByVal IdChannel As Integer, ByVal DataType As Integer) As Integer
-        If DataType = 4 Then Return NumLayersForDetection(IdChannel)
+        If DataType = DetectionData Then Return NumLayersForDetection(IdChannel)
         Return nSamplers(IdChannel)
     End Function
     Private Function ChannelDepthCell(ByVal IdChannel As Integer, ByVal DataType As Integer) As Single
-        If DataType = 4 Then Return CScanMaxDepth / NumLayersForDetection(IdChannel)
+        If DataType = DetectionData Then Return CScanMaxDepth / NumLayersForDetection(IdChannel)
         Return DepthCell(IdChannel)
     End Function
     Public Function GetSweepFromX(ByVal IdChannel As Integer, ByVal X As Single, ByRef IdSweep As Integer) As Boolean
@@ -227,10 +224,9 @@ Module ReviewModule
         'Analisi del Primo Scan file relativo allo swath attuale
         'Determinazione massimo numero di sweep
         nFileSwath = 0
-        Dim ScanF As New ScanFileInfo
         For i = 1 To FilesScan.Count
             ' Only DataType 1 files set the sweep limit here.
-            If FilesScan.Item(i).IdSwath = IdSwath And FilesScan.Item(i).DataType = 1 Then
+            If FilesScan.Item(i).IdSwath = IdSwath And FilesScan.Item(i).DataType = RawData Then
                 nFileSwath = Math.Max(nFileSwath, FilesScan.Item(i).IDSweepMax(IdChannel))
             End If
         Next i
@@ -550,7 +546,7 @@ Module ReviewModule
 
             'Il metodo prevede che le linee siano allineate a DepthMax
             'Cerco Indice di partenza e di stop asse Y(Profondità)
-            If DataType = 4 Then
+            If DataType = DetectionData Then
                 IdSampYMin = 1
                 IdSampYMax = 1
             Else
@@ -606,7 +602,7 @@ Module ReviewModule
         Dim CurrentArray As GPR_SYSTEM_ChannelArray
         Dim iSweep As Integer
         Dim i As Integer
-        Dim nSweep As Double
+        Dim DeltaTime As Double
         Dim MinDeltaTime As Double
         Dim MinDeltaSweep As Integer
         Static CTS() As Single 'Array Cscan timestamp
@@ -625,9 +621,9 @@ Module ReviewModule
         MinDeltaSweep = 0
         If Idmarker > 0 And Idmarker <= MyTrajectoryManager.NMarkers Then
             For iSweep = 1 To nCTS
-                nSweep = Math.Abs(MyTrajectoryManager.Points(Idmarker).Time - CTS(iSweep))
-                If nSweep < MinDeltaTime And (CTS(iSweep) > 0.00001 Or iSweep = 1) Then
-                    MinDeltaTime = nSweep
+                DeltaTime = Math.Abs(MyTrajectoryManager.Points(Idmarker).Time - CTS(iSweep))
+                If DeltaTime < MinDeltaTime And (CTS(iSweep) > 0.00001 Or iSweep = 1) Then
+                    MinDeltaTime = DeltaTime
                     MinDeltaSweep = iSweep
                 End If
             Next iSweep
@@ -707,7 +703,7 @@ Module ReviewModule
             FileCScan = Path2 & "\CScan_0" & CStr(Array.Id) + ".CScan"
             CampYMax = 0
 
-            For DataType = 4 To 3 Step -1
+            For DataType = DetectionData To MigratedData Step -1
                 nCscanFile = 0
                 For l = 1 To FilesScan.Count
                     If FilesScan.Item(l).IdSwath = IdSwath And FilesScan.Item(l).DataType = DataType Then
@@ -717,7 +713,7 @@ Module ReviewModule
                 Next l
 
                 If nCscanFile > 0 Then
-                    If DataType = 3 Then
+                    If DataType = MigratedData Then
                         If CampYMax = 0 Then
                             ' The header of the last matching file supplies IdSweepMax for each
                             ' channel.
@@ -847,25 +843,25 @@ Module ReviewModule
         Dim lBuffer As Long
         Dim i0 As Integer
         Dim i1 As Integer
-        Dim Channel As GPR_SYSTEM_ChannelArray
+        Dim CurrentArray As GPR_SYSTEM_ChannelArray
         Dim Unlimited As Boolean
         Dim IdCh As Integer
 
 
         lBuffer = 0
-        Channel = MySystemConfig.ChannelsArray.Item(IdArray - 1)
+        CurrentArray = MySystemConfig.ChannelsArray.Item(IdArray - 1)
         Unlimited = False
 
         'Calcola di quanti punti si sposta su dx tra ogni Scan
         'Calcola gli ID dei sweep relativi
         'Calcola i Sample da prendere!
-        If Channel Is Nothing = True Then
+        If CurrentArray Is Nothing = True Then
             Exit Sub
         End If
-        CampX = Channel.Channels.Count
+        CampX = CurrentArray.Channels.Count
 
-        For l = 0 To Channel.Channels.Count - 1
-            IdCh = Channel.Channels.Item(l).Id
+        For l = 0 To CurrentArray.Channels.Count - 1
+            IdCh = CurrentArray.Channels.Item(l).Id
 
             ' Each channel has its own offset, so the same X maps to a different sweep on each
             ' channel.
@@ -886,7 +882,7 @@ Module ReviewModule
                 For l1 = 1 To CampDepth
                     Depth(l1) = ((l1 - 1) * ChannelDepthCell(IdCh, DataType)) + DepthMin
                 Next l1
-                ReDim Value(ChannelSamples(IdCh, DataType) * CInt(Channel.Channels.Count))
+                ReDim Value(ChannelSamples(IdCh, DataType) * CurrentArray.Channels.Count)
             End If
 
             Call DXIin.GetBscanFromBuffer(Path, MySystemConfig, IdSwath, IdCh, DataType, IdSamp, IdSamp, i0, i1, lBuffer, Value)

@@ -59,7 +59,6 @@ Public Class TrajectoryManager
     Public Sub EndPhase(ByVal LastTimeStamp As Double, ByVal FileGec As String)
 
         Dim Delta As Single
-        Dim NewPoint As New Marker
 
         Delta = 2.0#
 
@@ -98,9 +97,9 @@ Public Class TrajectoryManager
         ' Scales the measured distances to the new length. Example: distances 0, 3 and 5 with
         ' NewLenght 10 become 0, 6 and 10. At 0.001 or less the measured distances are kept.
         If NewLenght > 0.001 Then
-            Dim fdd As Single = NewLenght / CurvAbs(NMarkers)
+            Dim ScaleFactor As Single = NewLenght / CurvAbs(NMarkers)
             For i = 1 To NMarkers
-                CurvAbs(i) = CurvAbs(i) * fdd
+                CurvAbs(i) = CurvAbs(i) * ScaleFactor
             Next
         End If
         For i = 1 To NMarkers
@@ -250,12 +249,8 @@ Public Class TrajectoryManager
     ''' </summary>
     Public Function GetCurrentSwathInfo(ByVal OriginalData As Boolean, ByRef FileGec_0 As String, ByRef Direction As String, ByRef InvertedDirection As Boolean, _
                                         ByRef TCoord As Single, ByRef LCoord As Single) As Integer
-        Dim i As Integer
-
         Dim NFileR As Integer
         Dim String_Read As String
-
-        i = 0
 
         If Not OriginalData Or Not My.Computer.FileSystem.FileExists(FileGec_0) Then
 
@@ -293,7 +288,7 @@ Public Class TrajectoryManager
 
         End If
 
-        GetCurrentSwathInfo = i
+        GetCurrentSwathInfo = 0
 
     End Function
 
@@ -362,7 +357,7 @@ Public Class TrajectoryManager
 
                     ModuleGeographical.UpdateLastMarker(Points(NMarkers).Time, Points(NMarkers).XH, Points(NMarkers).YH, Points(NMarkers).ZH)
                 Else
-                    ReturnCode = &H82
+                    ReturnCode = Error_JumpPosition
                 End If
             End If
         End If
