@@ -575,7 +575,7 @@ Friend Class ACQ_Channel
                 MySweeps(IdSweep).Process_DynamicCompensation(MyVar.DataType_ProcessedData, STC, True)
             Next
         ElseIf UCase(Mid(Command, 1, 12)) = "MIGRATION_TD" Then
-            ComputeMask(256, 1, CampY, CSng(0), MyVar.StandardPropVel, CSng(0.01), YCell, YTimeCell, CSng(0), CSng(0), CSng(0), CSng(0))
+            ComputeMask(256, 1, CampY, 0, MyVar.StandardPropVel, 0.01, YCell, YTimeCell, 0, 0, 0, 0)
 
             For IdSweep = 1 To CampX
                 ComputeMigration2D(True, IdSweep)

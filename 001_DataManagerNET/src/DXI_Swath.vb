@@ -107,7 +107,6 @@ Class DXI_Swath
 
     Public Function ResetData() As Boolean
         Dim I As Integer
-        Dim Err As Boolean = False
 
         ' Only scan data is released. Timestamps and CurrentX keep their values, and False is
         ' always returned.
@@ -118,7 +117,7 @@ Class DXI_Swath
             Me.NScans = 0
         End If
 
-        Return Err
+        Return False
     End Function
 
     '--------------------------------------------
@@ -170,10 +169,9 @@ Class DXI_Swath
         Me.MyTimeStamp(IdChannel).TimeStamp(LastSweep) = TimeStamp
         Me.MyTimeStamp(IdChannel).IdSweepMax = LastSweep
         Me.CurrentX(IdChannel) = X
-        I = 0
         Me.MyDataValid = True
 
-        Return I
+        Return 0
     End Function
 
     Public Sub WriteEndAcq()
